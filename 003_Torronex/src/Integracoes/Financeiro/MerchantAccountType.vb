@@ -1,0 +1,3 @@
+Namespace Integracoes.Financeiro
+
+End Namespace

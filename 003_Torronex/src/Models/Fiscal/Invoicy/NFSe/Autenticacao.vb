@@ -1,0 +1,3 @@
+Namespace Models.Fiscal.Invoicy.NFSe
+
+End Namespace
