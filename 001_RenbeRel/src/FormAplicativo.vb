@@ -179,8 +179,8 @@ Public Class FormAplicativo
     Private Sub FormAtualiza_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         Try
             Dim objApi As New clsApi
-            objApi.ConfiguraApi("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
-            objApi.RequisicaoAPIRest("GET", "/v1/company", "", "json")
+            objApi.Configure("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
+            objApi.Execute("GET", "/v1/company", "", "json")
             If objApi.Success Then
                 Dim JsonP As JObject = JObject.Parse(objApi.Conteudo)
                 Me.Text += " / " & JsonP.Item("data").Item("attributes").Item("name").ToString()
@@ -198,17 +198,17 @@ Public Class FormAplicativo
 
 
     Private Sub Lista_ItemCheck(sender As Object, e As System.Windows.Forms.ItemCheckEventArgs) Handles Lista.ItemCheck
-        AppGlobals.objControles.ListView.ItemCheckedBC(Lista, e)
+        AppGlobals.objControles.ListView.ChecarItemBC(Lista, e)
     End Sub
 
 
     Private Sub Lista_KeyDown(sender As Object, e As KeyEventArgs) Handles Lista.KeyDown
         ' Numeric keypad + and - select or clear all items.
         If e.KeyCode = Keys.Add Then
-            objControles.ListView.SelecionarItems(Lista, True)
+            objControles.ListView.ChecarItems(Lista, True)
         End If
         If e.KeyCode = Keys.Subtract Then
-            objControles.ListView.SelecionarItems(Lista, False)
+            objControles.ListView.ChecarItems(Lista, False)
         End If
     End Sub
 
@@ -231,7 +231,7 @@ Public Class FormAplicativo
 
         Dim listapdv As New List(Of Models.ProductDTO)
         Dim objApi As New clsApi
-        objApi.ConfiguraApi("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
+        objApi.Configure("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
 
         ' Pages of 100 are followed through links.next. The base URL is stripped because
         ' ConfiguraApi already prefixes it. The loop ends when next is absent or empty.
@@ -239,7 +239,7 @@ Public Class FormAplicativo
         AppGlobals.objFuncoes.GravarLog("logApi", "BtnBaixar_Click", url, False)
 
         While True
-            objApi.RequisicaoAPIRest("GET", url, "", "json")
+            objApi.Execute("GET", url, "", "json")
             ' On a failed page nothing is saved and VerificarItems is not run, so the previous
             ' ListaProdutos.json stays in use.
             If objApi.Success Then
@@ -480,9 +480,9 @@ Public Class FormAplicativo
             sb.Append("}")
 
             Dim objApi As New clsApi
-            objApi.ConfiguraApi("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
+            objApi.Configure("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
             AppGlobals.objArquivos.SalvarArquivo(My.Application.Info.DirectoryPath + "\Temp\", "UltimaCarga.json", sb.ToString(), False)
-            objApi.RequisicaoAPIRest("POST", "/v2/bulk/products", sb.ToString(), "json")
+            objApi.Execute("POST", "/v2/bulk/products", sb.ToString(), "json")
             If objApi.Success Then
                 MsgBox("Carga de dados efetuada com sucesso." & vbCrLf & "Aguarde de 5 a 10 minutos para fazer um novo Download.", MsgBoxStyle.Information)
                 ' The upload time is recorded only on success. The Delivery column is not

@@ -12,7 +12,7 @@ Public Class FormNEDelivery
 
         ' listaprodutos must be set before the form loads.
         For Each Item As ProductDTO In listaprodutos
-            objControles.ListView.AdicionarItem(Lista, "", "", {Item.external_code, Item.ean, StrConv(Item.name, VbStrConv.ProperCase), StrConv(Item.category_name, VbStrConv.ProperCase), Item.price, Item.stock})
+            objControles.ListView.AdicionarItem(Lista, "", "", {Item.external_code, Item.ean, StrConv(Item.name, VbStrConv.ProperCase), StrConv(Item.category_name, VbStrConv.ProperCase), CStr(Item.price), CStr(Item.stock)})
         Next
 
         For Each li As ListViewItem In Lista.Items
@@ -36,12 +36,12 @@ Public Class FormNEDelivery
     End Sub
 
     Private Sub Lista_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles Lista.ItemCheck
-        objControles.ListView.ItemCheckedBC(Lista, e)
+        objControles.ListView.ChecarItemBC(Lista, e)
     End Sub
 
     Private Sub Lista_KeyDown(sender As Object, e As KeyEventArgs) Handles Lista.KeyDown
-        If e.KeyCode = Keys.Add Then objControles.ListView.SelecionarItems(Lista, True)
-        If e.KeyCode = Keys.Subtract Then objControles.ListView.SelecionarItems(Lista, False)
+        If e.KeyCode = Keys.Add Then objControles.ListView.ChecarItems(Lista, True)
+        If e.KeyCode = Keys.Subtract Then objControles.ListView.ChecarItems(Lista, False)
     End Sub
 
     Private Sub BtnCadastrar_Click(sender As Object, e As EventArgs) Handles BtnCadastrar.Click
@@ -89,12 +89,12 @@ Public Class FormNEDelivery
 
 
             objApi = New clsApi
-            objApi.ConfiguraApi("https://app.deliveryvip.com.br/api", "Token token=" & objParametros.Token, True)
+            objApi.Configure("https://app.deliveryvip.com.br/api", "Token token=" & objParametros.Token, True)
 
             ' Written before the request, so the last body stays on disk even if the call fails or
             ' throws.
             objArquivos.SalvarArquivo(My.Application.Info.DirectoryPath & "\Temp\", "UltimoCadastro.json", body.ToString, False)
-            objApi.RequisicaoAPIRest("POST", "/v2/bulk/products/create-or-update", body.ToString, "json")
+            objApi.Execute("POST", "/v2/bulk/products/create-or-update", body.ToString, "json")
 
 
             If objApi.Success Then

@@ -54,7 +54,7 @@ Public Class FormNELocal
     End Sub
 
     Private Sub Lista_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles Lista.ItemCheck
-        objControles.ListView.ItemCheckedBC(Lista, e)
+        objControles.ListView.ChecarItemBC(Lista, e)
     End Sub
 
     Private Sub BtnCancelar_Click(sender As Object, e As EventArgs) Handles BtnCancelar.Click

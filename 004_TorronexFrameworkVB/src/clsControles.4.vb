@@ -10,7 +10,7 @@ Partial Public Class clsControles
             Dim UpValores As String = ""
             Dim Campo As String = ""
             Dim DadosID As String
-            If Not ValidarCamposObrigatorios(Formulario, Nothing) Then
+            If Not ValidarCamposObrigatorios(Formulario, CType(Nothing, TextBox)) Then
                 Return False
             End If
             DadosID = If(Controle.AccessibleName <> "", Controle.AccessibleName, Controle.Name)

@@ -83,7 +83,7 @@ Partial Public Class clsControles
                     End If
                 ElseIf AtributoValor = "CN" Then
                     Dim i As Integer = 0
-                    For Each val In CType(celula, DataGridViewComboBoxCell).Items()
+                    For Each val As Object In CType(celula, DataGridViewComboBoxCell).Items()
                         If InStr(val, "-") Then
                             If Valor = Split(val.ToString, "-")(0) Then
                                 celula.Value = CType(celula, DataGridViewComboBoxCell).Items(i)

@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 Partial Public Class clsControles
     Private Shared objFuncoes As New clsFuncoes
     Private Shared objArquivos As New clsArquivos
-    Private Shared objValidacoes As New clsValidacoes
+    Private Shared objValidacoes As New clsFuncoes
     Private Shared NomeGrupo As String
     Public TextBox As New clsTextBox
     Public ComboBox As New clsComboBox

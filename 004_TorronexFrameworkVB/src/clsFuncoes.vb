@@ -1003,7 +1003,7 @@ Public Class clsFuncoes
 
 #Region "Números"
 
-  Private Function ValidarNumero(Numero As String) As Boolean
+  Public Function ValidarNumero(Numero As String) As Boolean
     If Trim(Numero) = "" Then
       Return True
     End If

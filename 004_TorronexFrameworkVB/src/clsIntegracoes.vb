@@ -122,7 +122,7 @@ Public Class clsIntegracoes
                 ' log files are deleted only when it is True.
                 Result = CBool(EnviarMailGunApi("Arquivos de Logs - " & Empresa, MontarHtmlEmail(strMensagem, "12345678000199"), "sistemas@erp-vendor.example", "desenvolvimento@erp-vendor.example", strArquivos, "", "", False))
                 If Result Then
-                    objArquivo.DeletarArquivosEx(PathLogFiles, "log*.txt")
+                    objArquivo.DeletarArquivosDiretorio(PathLogFiles, "log*.txt")
                 End If
             End If
             Return Result

@@ -178,4 +178,34 @@ namespace Models.Robo
         public string points_total { get; set; }
         public Item item { get; set; }
     }
+    /// <summary>
+    /// One add-on that can be picked inside a Complemento group.
+    /// </summary>
+    public class Complement
+    {
+        public int id { get; set; }
+        public int store_id { get; set; }
+        public int complement_group_id { get; set; }
+        public string name { get; set; }
+        public string price { get; set; }
+        public string created_at { get; set; }
+        public string updated_at { get; set; }
+        public object deleted_at { get; set; }
+    }
+
+    /// <summary>
+    /// The catalogue item a cart line refers to, with its add-on groups.
+    /// </summary>
+    public class Item
+    {
+        public int id { get; set; }
+        public int store_id { get; set; }
+        public int category_id { get; set; }
+        public string name { get; set; }
+        public object description { get; set; }
+        public string price { get; set; }
+        public string created_at { get; set; }
+        public string updated_at { get; set; }
+        public List<Complemento> complementos { get; set; }
+    }
 }

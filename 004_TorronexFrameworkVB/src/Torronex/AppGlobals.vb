@@ -7,6 +7,7 @@ Public Module AppGlobals
 
     Property Logs_Arquivo As String
     Property Logs_Diretorio As String
+    Public objFuncoes As New clsFuncoes
     ''' <summary>
     ''' Module-level list shared by every caller; List(Of T) does no locking of its own.
     ''' </summary>
