@@ -1,0 +1,41 @@
+#!/usr/bin/env bash
+# Installs what this machine lacks (first run), starts MariaDB and PostgreSQL when they are not running and
+# (re)creates the sample ERP databases of stubs/erp. Usage: scripts/services.sh
+set -euo pipefail
+top=$(cd "$(dirname "$0")/.." && pwd)
+
+need=()
+command -v mono >/dev/null || need+=(mono-complete)
+command -v mysqld >/dev/null || need+=(mariadb-server)
+command -v pg_ctlcluster >/dev/null || need+=(postgresql)
+command -v xvfb-run >/dev/null || need+=(xvfb xauth)
+command -v gcc >/dev/null || need+=(gcc)
+locale -a 2>/dev/null | grep -qi 'pt_BR.utf8' || need+=(locales)
+if [ ${#need[@]} -gt 0 ]; then
+  apt-get update -qq
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null
+fi
+if ! locale -a 2>/dev/null | grep -qi 'pt_BR.utf8'; then
+  sed -i 's/^# *pt_BR.UTF-8/pt_BR.UTF-8/' /etc/locale.gen && locale-gen >/dev/null
+fi
+command -v dotnet >/dev/null || { echo "the .NET SDK (dotnet) is needed"; exit 1; }
+
+mysqladmin ping >/dev/null 2>&1 || service mariadb start >/dev/null
+pg_isready -q -h 127.0.0.1 || service postgresql start >/dev/null
+for i in $(seq 30); do mysqladmin ping >/dev/null 2>&1 && pg_isready -q -h 127.0.0.1 && break; sleep 1; done
+
+for erp in torronex parse; do
+  mysql -u root -e "DROP DATABASE IF EXISTS renberel_$erp; CREATE DATABASE renberel_$erp CHARACTER SET utf8mb4;
+    CREATE USER IF NOT EXISTS 'renberel'@'localhost' IDENTIFIED BY 'renberel';
+    CREATE USER IF NOT EXISTS 'renberel'@'127.0.0.1' IDENTIFIED BY 'renberel';
+    GRANT ALL ON renberel_$erp.* TO 'renberel'@'localhost'; GRANT ALL ON renberel_$erp.* TO 'renberel'@'127.0.0.1';"
+  mysql -u root "renberel_$erp" < "$top/stubs/erp/$erp.sql"
+done
+
+psql_root() { su postgres -c "psql -q -v ON_ERROR_STOP=1 $*" >/dev/null; }
+psql_root -c "\"DO \\\$\\\$BEGIN IF NOT EXISTS (SELECT FROM pg_roles WHERE rolname='renberel') THEN CREATE ROLE renberel LOGIN PASSWORD 'renberel'; END IF; END\\\$\\\$\""
+for erp in sysmo superus; do
+  psql_root -c "\"DROP DATABASE IF EXISTS renberel_$erp\"" -c "\"CREATE DATABASE renberel_$erp OWNER renberel\""
+  PGPASSWORD=renberel psql -q -v ON_ERROR_STOP=1 -h 127.0.0.1 -U renberel -d "renberel_$erp" -f "$top/stubs/erp/$erp.sql" >/dev/null
+done
+echo "services: MariaDB and PostgreSQL up, sample ERP databases loaded"
