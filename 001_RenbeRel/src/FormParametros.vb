@@ -6,6 +6,7 @@ Public Class FormParametros
     Private Sub FormParametros_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Token.Text = objArquivos.ReadINI("API", "Token", "", Arquivo)
         Aplicativo.Text = objArquivos.ReadINI("Sistema", "Aplicativo", "Colibri", Arquivo)
+        CodLoja.Text = objArquivos.ReadINI("Conexao", "CodLoja", "1", Arquivo)
         ' CStr(True) writes "True" and CBool reads it back. Any other text in this key throws on
         ' load.
         EnviarStatus.Checked = CBool(objArquivos.ReadINI("Sistema", "EnviarStatus", CStr(True), Arquivo))
@@ -20,6 +21,7 @@ Public Class FormParametros
     Private Sub BtnConfirmar_Click(sender As Object, e As EventArgs) Handles BtnConfirmar.Click
         objArquivos.WriteINI("API", "Token", Token.Text, Arquivo)
         objArquivos.WriteINI("Sistema", "Aplicativo", Aplicativo.Text, Arquivo)
+        objArquivos.WriteINI("Conexao", "CodLoja", CodLoja.Text, Arquivo)
         objArquivos.WriteINI("Sistema", "EnviarStatus", CStr(EnviarStatus.Checked), Arquivo)
         objArquivos.WriteINI("Conexao", "EnderecoIP", EnderecoIP.Text, Arquivo)
         objArquivos.WriteINI("Conexao", "Banco", Banco.Text, Arquivo)

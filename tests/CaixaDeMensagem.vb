@@ -1,0 +1,37 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' Answers the message boxes that a test meets the way a user would: each box gets the next answer
+''' given (OK, or Yes for a question, when none is left) and its text is kept in Textos.
+''' </summary>
+Public Class CaixaDeMensagem
+    Implements IDisposable
+
+    Public ReadOnly Textos As New List(Of String)
+    Private ReadOnly Respostas As New Queue(Of DialogResult)
+    Private WithEvents Relogio As New Timer With {.Interval = 50}
+
+    Public Sub New(ParamArray respostas() As DialogResult)
+        For Each r In respostas
+            Me.Respostas.Enqueue(r)
+        Next
+        Relogio.Start()
+    End Sub
+
+    Private Sub Relogio_Tick(sender As Object, e As EventArgs) Handles Relogio.Tick
+        For Each caixa As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If caixa.GetType().Name <> "MessageBoxForm" OrElse Not caixa.Visible Then Continue For
+            Dim campo = caixa.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Textos.Add(CStr(campo.GetValue(caixa)))
+            Dim botoes = caixa.Controls.OfType(Of Button)().ToList()
+            Dim resposta = If(Respostas.Count > 0, Respostas.Dequeue(), DialogResult.OK)
+            Dim nome = If(resposta = DialogResult.OK AndAlso Not botoes.Any(Function(b) b.Text = "OK"), "Yes", resposta.ToString())
+            botoes.First(Function(b) b.Text = nome).PerformClick()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Relogio.Dispose()
+    End Sub
+End Class

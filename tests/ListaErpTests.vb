@@ -1,0 +1,48 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+
+Public Class ListaErpTests
+    Public Shared Function AbrirAplicativo() As RenbeRel.FormAplicativo
+        RenbeRel.objParametros.InicializarParametros()
+        Dim form As New RenbeRel.FormAplicativo()
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    Public Shared Function Linha(form As RenbeRel.FormAplicativo, codigo As String) As ListViewItem
+        Return form.Lista.Items.Cast(Of ListViewItem)().SingleOrDefault(Function(i) i.SubItems(1).Text = codigo)
+    End Function
+
+    Public Shared Sub Disparar(controle As Control, evento As String, args As EventArgs)
+        controle.GetType().GetMethod("On" & evento, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(controle, {args})
+        Application.DoEvents()
+    End Sub
+
+    <Theory>
+    <InlineData("torronex", "renberel_torronex", "3306", "", "1004", "", "Padaria")>
+    <InlineData("parse", "renberel_parse", "3306", "", "1004", "", "Padaria")>
+    <InlineData("sysmo", "renberel_sysmo", "5432", "sysmo", "1002", "", "Mercearia")>
+    <InlineData("superus", "superus", "5432", "renberel_superus", "1002", "", "MERCEARIA")>
+    Public Sub RefreshListsTheChosenStoreFromEachErp(aplicativo As String, banco As String, porta As String, schema As String, codigo As String, ean As String, categoria As String)
+        File.Delete(Path.Combine(Ambiente.PastaPrograma, "ListaProdutos.json"))
+        Ambiente.EscreverIni(aplicativo, banco, porta, "1", schema)
+        Using form = AbrirAplicativo()
+            ' The torronex sample's Bazar group is not sent to the web: 5 of its 6 products.
+            Assert.Equal(5, form.Lista.Items.Count)
+            Dim feijao = Linha(form, "1002")
+            Assert.Equal("8,49", feijao.SubItems(5).Text)
+            Assert.Equal("7,99", feijao.SubItems(6).Text)
+            Assert.Equal(ean, Linha(form, codigo).SubItems(2).Text)
+            Assert.Equal(categoria, Linha(form, codigo).SubItems(4).Text)
+
+            ' Store 2 through Parâmetros' file and "Atualizar Lista".
+            Ambiente.EscreverIni(aplicativo, banco, porta, "2", schema)
+            form.MenuComandos.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Atualizar Lista").PerformClick()
+            Application.DoEvents()
+            Assert.Equal("26,50", Linha(form, "1001").SubItems(5).Text)
+        End Using
+    End Sub
+End Class
