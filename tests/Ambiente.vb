@@ -1,17 +1,43 @@
+Imports System.Diagnostics
 Imports System.IO
+Imports System.Net.Sockets
 
 ''' <summary>
 ''' What the tests share: RenbeRel.ini beside the program, pointed at the sample ERP databases
-''' that scripts/services.sh creates.
+''' that scripts/services.sh creates, and the stand-in servers of stubs/.
 ''' </summary>
 Public Module Ambiente
     Public ReadOnly Property PastaPrograma As String = RenbeRel.My.Application.Info.DirectoryPath
+    Public ReadOnly Property Raiz As String = Path.GetFullPath(Path.Combine(PastaPrograma, "..", "..", "..", ".."))
+    ''' <summary>Closed ports unless a test starts the stand-in.</summary>
+    Public Property UrlApi As String = "http://127.0.0.1:1/api"
 
     Public Sub EscreverIni(aplicativo As String, banco As String, porta As String, loja As String, Optional schema As String = "", Optional token As String = "tk-teste")
         File.WriteAllLines(Path.Combine(PastaPrograma, "RenbeRel.ini"), {
             "[Sistema]", "Aplicativo=" & aplicativo, "EnviarStatus=True",
             "[Conexao]", "CodLoja=" & loja, "EnderecoIP=127.0.0.1", "Porta=" & porta, "Banco=" & banco, "Schema=" & schema,
             "Usuario=renberel", "Senha=renberel",
-            "[API]", "Token=" & token})
+            "[API]", "Token=" & token, "Url=" & UrlApi})
     End Sub
+
+    ''' <summary>
+    ''' Starts a python stand-in server of stubs/ on a free port and waits until it answers.
+    ''' </summary>
+    Public Function IniciarServidor(script As String, argumentos As String, ByRef porta As Integer) As Process
+        Dim livre As New TcpListener(Net.IPAddress.Loopback, 0)
+        livre.Start()
+        porta = CType(livre.LocalEndpoint, Net.IPEndPoint).Port
+        livre.Stop()
+        Dim processo = Process.Start(New ProcessStartInfo("python3", $"""{Path.Combine(Raiz, script)}"" --porta {porta} {argumentos}") With {.UseShellExecute = False})
+        For i = 1 To 100
+            Try
+                Using cliente As New TcpClient("127.0.0.1", porta)
+                    Return processo
+                End Using
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Throw New TimeoutException(script)
+    End Function
 End Module

@@ -179,7 +179,7 @@ Public Class FormAplicativo
     Private Sub FormAtualiza_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         Try
             Dim objApi As New clsApi
-            objApi.Configure("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
+            objApi.Configure(objParametros.UrlApi, "Token token=" & objParametros.Token, True)
             objApi.Execute("GET", "/v1/company", "", "json")
             If objApi.Success Then
                 Dim JsonP As JObject = JObject.Parse(objApi.Conteudo)
@@ -231,7 +231,7 @@ Public Class FormAplicativo
 
         Dim listapdv As New List(Of Models.ProductDTO)
         Dim objApi As New clsApi
-        objApi.Configure("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
+        objApi.Configure(objParametros.UrlApi, "Token token=" & objParametros.Token, True)
 
         ' Pages of 100 are followed through links.next. The base URL is stripped because
         ' ConfiguraApi already prefixes it. The loop ends when next is absent or empty.
@@ -251,7 +251,7 @@ Public Class FormAplicativo
                 Next
 
                 If Not IsNothing(JsonO.Item("links").Item("next")) Then
-                    url = JsonO.Item("links").Item("next").ToString.Replace("https://app.lanvolor.example/api", "")
+                    url = JsonO.Item("links").Item("next").ToString.Replace(objParametros.UrlApi, "")
                     AppGlobals.objFuncoes.GravarLog("logApi", "BtnBaixar_Click", url, False)
                     If url <> "" Then
                         Continue While
@@ -480,7 +480,7 @@ Public Class FormAplicativo
             sb.Append("}")
 
             Dim objApi As New clsApi
-            objApi.Configure("https://app.lanvolor.example/api", "Token token=" & objParametros.Token, True)
+            objApi.Configure(objParametros.UrlApi, "Token token=" & objParametros.Token, True)
             AppGlobals.objArquivos.SalvarArquivo(My.Application.Info.DirectoryPath + "\Temp\", "UltimaCarga.json", sb.ToString(), False)
             objApi.Execute("POST", "/v2/bulk/products", sb.ToString(), "json")
             If objApi.Success Then

@@ -89,7 +89,7 @@ Public Class FormNEDelivery
 
 
             objApi = New clsApi
-            objApi.Configure("https://app.deliveryvip.com.br/api", "Token token=" & objParametros.Token, True)
+            objApi.Configure(objParametros.UrlApi, "Token token=" & objParametros.Token, True)
 
             ' Written before the request, so the last body stays on disk even if the call fails or
             ' throws.

@@ -10,6 +10,7 @@ Public Class Parametros
     Property Usuario As String
     Property Senha As String
     Property Token As String
+    Property UrlApi As String
 
     ''' <summary>
     ''' Fills the shared objParametros instance rather than this one. The INI file is expected to
@@ -34,6 +35,7 @@ Public Class Parametros
             objParametros.Usuario = objArquivos.ReadINI("Conexao", "Usuario", "", Arquivo)
             objParametros.Senha = objArquivos.ReadINI("Conexao", "Senha", "", Arquivo)
             objParametros.Token = objArquivos.ReadINI("API", "Token", "", Arquivo)
+            objParametros.UrlApi = objArquivos.ReadINI("API", "Url", "https://app.lanvolor.example/api", Arquivo)
         Catch ex As Exception
             objFuncoes.GravarLogEx("Parametros", "InicializarParametros", ex, False)
         End Try
