@@ -11,10 +11,11 @@ Public Module Ambiente
     Public ReadOnly Property Raiz As String = Path.GetFullPath(Path.Combine(PastaPrograma, "..", "..", "..", ".."))
     ''' <summary>Closed ports unless a test starts the stand-in.</summary>
     Public Property UrlApi As String = "http://127.0.0.1:1/api"
+    Public Property UrlAtualizacao As String = "http://127.0.0.1:1/setup/"
 
     Public Sub EscreverIni(aplicativo As String, banco As String, porta As String, loja As String, Optional schema As String = "", Optional token As String = "tk-teste")
         File.WriteAllLines(Path.Combine(PastaPrograma, "RenbeRel.ini"), {
-            "[Sistema]", "Aplicativo=" & aplicativo, "EnviarStatus=True",
+            "[Sistema]", "Aplicativo=" & aplicativo, "EnviarStatus=True", "UrlAtualizacao=" & UrlAtualizacao,
             "[Conexao]", "CodLoja=" & loja, "EnderecoIP=127.0.0.1", "Porta=" & porta, "Banco=" & banco, "Schema=" & schema,
             "Usuario=renberel", "Senha=renberel",
             "[API]", "Token=" & token, "Url=" & UrlApi})

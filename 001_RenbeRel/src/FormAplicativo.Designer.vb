@@ -44,6 +44,7 @@ Partial Class FormAplicativo
         Me.MenuSobre = New System.Windows.Forms.ToolStripMenuItem()
         Me.TutorialDeAjudaToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.BuscarAtualizaçãoToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.SobreOAplicativoToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.BtnAtualizar = New System.Windows.Forms.Button()
         Me.Busca = New System.Windows.Forms.TextBox()
         Me.PanelMsg.SuspendLayout()
@@ -224,7 +225,7 @@ Partial Class FormAplicativo
         '
         'MenuSobre
         '
-        Me.MenuSobre.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.TutorialDeAjudaToolStripMenuItem, Me.BuscarAtualizaçãoToolStripMenuItem})
+        Me.MenuSobre.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.TutorialDeAjudaToolStripMenuItem, Me.BuscarAtualizaçãoToolStripMenuItem, Me.SobreOAplicativoToolStripMenuItem})
         Me.MenuSobre.Name = "MenuSobre"
         Me.MenuSobre.Size = New System.Drawing.Size(49, 20)
         Me.MenuSobre.Text = "Sobre"
@@ -240,6 +241,12 @@ Partial Class FormAplicativo
         Me.BuscarAtualizaçãoToolStripMenuItem.Name = "BuscarAtualizaçãoToolStripMenuItem"
         Me.BuscarAtualizaçãoToolStripMenuItem.Size = New System.Drawing.Size(173, 22)
         Me.BuscarAtualizaçãoToolStripMenuItem.Text = "Buscar Atualização"
+        '
+        'SobreOAplicativoToolStripMenuItem
+        '
+        Me.SobreOAplicativoToolStripMenuItem.Name = "SobreOAplicativoToolStripMenuItem"
+        Me.SobreOAplicativoToolStripMenuItem.Size = New System.Drawing.Size(173, 22)
+        Me.SobreOAplicativoToolStripMenuItem.Text = "Sobre o Aplicativo"
         '
         'BtnAtualizar
         '
@@ -310,6 +317,7 @@ Partial Class FormAplicativo
     Friend WithEvents MenuComandos As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MenuSobre As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents BuscarAtualizaçãoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SobreOAplicativoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ParâmetrosToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents SairDoAplicativoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents TutorialDeAjudaToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -34,7 +34,7 @@ Public Class FormAplicativo
         ' gives "2.05.012". Revision is used, not Build.
         Dim versao As String = My.Application.Info.Version.Major & "." & Format(My.Application.Info.Version.Minor, "00") & "." & Format(My.Application.Info.Version.Revision, "000")
         ' When this returns True, the form closes and the application exits.
-        If AppGlobals.objArquivos.VerificaVersaoWeb("https://lanvolor.example/setup/", My.Application.Info.DirectoryPath, "installrenberel.exe", versao, False) Then
+        If AppGlobals.objArquivos.VerificaVersaoWeb(objParametros.UrlAtualizacao, My.Application.Info.DirectoryPath, "installrenberel.exe", versao, False) Then
             Me.Close()
             Application.[Exit]()
         End If
@@ -574,7 +574,7 @@ Public Class FormAplicativo
                 Process.Start("https://ajuda.lanvolor.example/aplicativos/integrador-erps")
             Case "Buscar Atualização"
                 Dim versao As String = My.Application.Info.Version.Major & "." & Format(My.Application.Info.Version.Minor, "00") & "." & Format(My.Application.Info.Version.Revision, "000")
-                Dim result As Boolean = AppGlobals.objArquivos.VerificaVersaoWeb("https://lanvolor.example/setup/", My.Application.Info.DirectoryPath, "installrenberel.exe", versao, False)
+                Dim result As Boolean = AppGlobals.objArquivos.VerificaVersaoWeb(objParametros.UrlAtualizacao, My.Application.Info.DirectoryPath, "installrenberel.exe", versao, False)
                 If result = True Then
                     Me.Close()
                     Application.[Exit]()
@@ -582,6 +582,9 @@ Public Class FormAplicativo
                     MsgBox("O Aplicativo já encontra-se atualizado.", MsgBoxStyle.Information)
                 End If
             Case "Sobre o Aplicativo"
+                Using form As New WebPrint.FormSobre()
+                    form.ShowDialog()
+                End Using
         End Select
     End Sub
 

@@ -11,6 +11,7 @@ Public Class Parametros
     Property Senha As String
     Property Token As String
     Property UrlApi As String
+    Property UrlAtualizacao As String
 
     ''' <summary>
     ''' Fills the shared objParametros instance rather than this one. The INI file is expected to
@@ -36,6 +37,7 @@ Public Class Parametros
             objParametros.Senha = objArquivos.ReadINI("Conexao", "Senha", "", Arquivo)
             objParametros.Token = objArquivos.ReadINI("API", "Token", "", Arquivo)
             objParametros.UrlApi = objArquivos.ReadINI("API", "Url", "https://app.lanvolor.example/api", Arquivo)
+            objParametros.UrlAtualizacao = objArquivos.ReadINI("Sistema", "UrlAtualizacao", "https://lanvolor.example/setup/", Arquivo)
         Catch ex As Exception
             objFuncoes.GravarLogEx("Parametros", "InicializarParametros", ex, False)
         End Try
