@@ -32,6 +32,13 @@ for erp in torronex parse; do
   mysql -u root "renberel_$erp" < "$top/stubs/erp/$erp.sql"
 done
 
+# The framework's own database (tests and example) and the fixed web server of clsConexao.AbrirConexaoWeb.
+mysql -u root -e "CREATE DATABASE IF NOT EXISTS renberel_framework; GRANT ALL ON \`renberel\\_%\`.* TO 'renberel'@'localhost';
+  GRANT ALL ON \`renberel\\_%\`.* TO 'renberel'@'127.0.0.1'; CREATE DATABASE IF NOT EXISTS banco_web;
+  CREATE USER IF NOT EXISTS 'usuario_web'@'localhost' IDENTIFIED BY 'PASSWORD_PLACEHOLDER';
+  CREATE USER IF NOT EXISTS 'usuario_web'@'127.0.0.1' IDENTIFIED BY 'PASSWORD_PLACEHOLDER';
+  GRANT ALL ON banco_web.* TO 'usuario_web'@'localhost'; GRANT ALL ON banco_web.* TO 'usuario_web'@'127.0.0.1';"
+
 psql_root() { su postgres -c "psql -q -v ON_ERROR_STOP=1 $*" >/dev/null; }
 psql_root -c "\"DO \\\$\\\$BEGIN IF NOT EXISTS (SELECT FROM pg_roles WHERE rolname='renberel') THEN CREATE ROLE renberel LOGIN PASSWORD 'renberel'; END IF; END\\\$\\\$\""
 for erp in sysmo superus; do

@@ -22,14 +22,14 @@ Public Module Ambiente
     End Sub
 
     ''' <summary>
-    ''' Starts a python stand-in server of stubs/ on a free port and waits until it answers.
+    ''' Starts python3 with argumentos ({0} is a free port, {1} the repository) and waits until it answers there.
     ''' </summary>
-    Public Function IniciarServidor(script As String, argumentos As String, ByRef porta As Integer) As Process
+    Public Function IniciarServidor(argumentos As String, ByRef porta As Integer) As Process
         Dim livre As New TcpListener(Net.IPAddress.Loopback, 0)
         livre.Start()
         porta = CType(livre.LocalEndpoint, Net.IPEndPoint).Port
         livre.Stop()
-        Dim processo = Process.Start(New ProcessStartInfo("python3", $"""{Path.Combine(Raiz, script)}"" --porta {porta} {argumentos}") With {.UseShellExecute = False})
+        Dim processo = Process.Start(New ProcessStartInfo("python3", String.Format(argumentos, porta, Raiz)) With {.UseShellExecute = False})
         For i = 1 To 100
             Try
                 Using cliente As New TcpClient("127.0.0.1", porta)
@@ -39,6 +39,6 @@ Public Module Ambiente
                 Threading.Thread.Sleep(100)
             End Try
         Next
-        Throw New TimeoutException(script)
+        Throw New TimeoutException(argumentos)
     End Function
 End Module

@@ -9,7 +9,7 @@ Imports Xunit
 Public Class AtualizacaoTests
     Private Shared Function IniciarSite(versao As String) As Process
         Dim porta As Integer
-        Dim site = Ambiente.IniciarServidor("stubs/atualizacao/servidor.py", "--versao " & versao, porta)
+        Dim site = Ambiente.IniciarServidor("""{1}/stubs/atualizacao/servidor.py"" --porta {0} --versao " & versao, porta)
         Ambiente.UrlAtualizacao = $"http://127.0.0.1:{porta}/setup/"
         Ambiente.EscreverIni("torronex", "renberel_torronex", "3306", "1")
         Ambiente.UrlAtualizacao = "http://127.0.0.1:1/setup/"

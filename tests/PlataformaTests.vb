@@ -15,7 +15,7 @@ Public Class PlataformaTests
 
     Public Sub New()
         Dim porta As Integer
-        Servidor = Ambiente.IniciarServidor("stubs/plataforma/servidor.py", "--token tk-teste --tamanho-maximo 2", porta)
+        Servidor = Ambiente.IniciarServidor("""{1}/stubs/plataforma/servidor.py"" --porta {0} --token tk-teste --tamanho-maximo 2", porta)
         Ambiente.UrlApi = $"http://127.0.0.1:{porta}/api"
         File.Delete(Path.Combine(Ambiente.PastaPrograma, "ListaProdutos.json"))
         Ambiente.EscreverIni("torronex", "renberel_torronex", "3306", "1")

@@ -15,7 +15,7 @@ Public Class clsConexao
     Public Property Registros As Integer
 
     Public DadosConexao As New ConexaoDTO
-    Public MyConn As MySqlConnection
+    Public MyConn As New MySqlConnection
     Private listaErros As New StringBuilder
 
     Public Sub SetarDadosConexao(Server As String, Port As Integer, Database As String, UserName As String, UserPass As String)
@@ -181,12 +181,15 @@ Public Class clsConexao
     End Function
 
 
+    ''' <summary>Servidor de AbrirConexaoWeb.</summary>
+    Public Property ServidorWeb As String = "mysql.servidor.example"
+
     Public Function AbrirConexaoWeb() As Boolean
         Try
             MyConn = New MySqlConnection
 
             If MyConn.State = ConnectionState.Closed Then
-                MyConn.ConnectionString = "server=mysql.servidor.example;port=3306;database=banco_web;user id=usuario_web;pwd=PASSWORD_PLACEHOLDER;persistsecurityinfo=True"
+                MyConn.ConnectionString = "server=" & ServidorWeb & ";port=3306;database=banco_web;user id=usuario_web;pwd=PASSWORD_PLACEHOLDER;persistsecurityinfo=True"
                 MyConn.Open()
                 If MyConn.State = ConnectionState.Open Then
                     objFuncoes.GravarLog("logConexoes", "AbrirConexaoWeb", Me.DadosConexao.DbName & "-" & Me.DadosConexao.ServerName & ":" & Me.DadosConexao.ServerPort, False)
@@ -584,7 +587,7 @@ Public Class clsConexao
             MyCmd.Parameters.AddWithValue("@filename", imgbytes)
             MyCmd.CommandText = "UPDATE " & Tabela & " SET " & Campo & "=@filename WHERE " & Condicao
             MyCmd.ExecuteNonQuery()
-
+            Return True
         Catch ex As MySqlException
             objFuncoes.GravarLogEx("logConexoes", "SalvarImagemMySQL", ex, True)
             AdicionarErro(ex.Message)
@@ -960,9 +963,9 @@ Public Class clsConexao
     '''</summary>
     Public Function SubstituirVariaveis(ByRef Texto As String, dt As DataTable, ArrayVariaveis As String) As String
         If dt.Rows.Count > 0 Then
-            For Each Variavel In ArrayVariaveis.Split(",")
+            For Each Variavel In ArrayVariaveis.Split(",").Select(Function(v) Trim(v))
                 If dt.Rows(0).Table.Columns.Contains(Variavel) And UCase(Texto).Contains("{" & UCase(Variavel) & "}") Then
-                    Texto = Replace(Texto, "{" & UCase(Variavel) & "}", dt.Rows(0).Item(Variavel))
+                    Texto = Replace(Texto, "{" & UCase(Variavel) & "}", dt.Rows(0).Item(Variavel), Compare:=CompareMethod.Text)
                 End If
             Next
         End If

@@ -164,7 +164,7 @@ Public Class clsCriptografia
 
     Public Function EncryptAes(inText As String, Optional Key As String = "") As String
         Try
-            inText = inText.Trim.Replace(" ", "+")
+            inText = inText.Trim
 
             If Trim(Key) = "" Then 'Alterada para sempre usar a key inserida 22/12/2021
                 Key = "SUA_CHAVE_AQUI"

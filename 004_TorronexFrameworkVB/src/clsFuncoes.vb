@@ -106,22 +106,22 @@ Public Class clsFuncoes
 
     If CInt(Mid(Num, 3, 1)) < 5 Then 'Se o terceiro digito for menor que 5, só desconsidera
       sValor2 = Mid(sValor, 1, Len(sValor) - 2)
-      Return Format(sValor2, "0.00")
+      Return Format(CDec(sValor2), "0.00")
     ElseIf CInt(Mid(Num, 3, 1)) > 5 Then 'Se o terceiro digito for maior que 5, acrescenta 1 ao segundo digito
       sValor2 = Mid(sValor, 1, Len(sValor) - 2)
       sValor2 = Convert.ToDouble(CDec(sValor2)) + CDbl("0,01")
-      Return Format(sValor2, "0.00")
+      Return Format(CDec(sValor2), "0.00")
     ElseIf NumeroImpar(Mid(Num, 2, 1)) Then 'Se o terceiro digito for igual a 5, verifica o segundo digito: Se for impar, acrescenta 1
       sValor2 = Mid(sValor, 1, Len(sValor) - 2)
       sValor2 = Convert.ToDouble(CDec(sValor2)) + CDbl("0,01")
-      Return Format(sValor2, "0.00")
+      Return Format(CDec(sValor2), "0.00")
     ElseIf CInt(Mid(Num, 4, 1)) = 0 Then 'Se o digito 4 for igual a 0 retorna apenas os 2 primeiros digitos
       sValor2 = Mid(sValor, 1, Len(sValor) - 2)
-      Return Format(sValor2, "0.00")
+      Return Format(CDec(sValor2), "0.00")
     Else
       sValor2 = Mid(sValor, 1, Len(sValor) - 2)
       sValor2 = Convert.ToDouble(CDec(sValor2)) + CDbl("0,01")
-      Return Format(sValor2, "0.00")
+      Return Format(CDec(sValor2), "0.00")
     End If
   End Function
 
@@ -423,12 +423,12 @@ Public Class clsFuncoes
         Case 20 To 99
           Dim vals = New String() {"Vinte", "Trinta", "Quarenta", "Cinquenta", "Sessenta", "Setenta", "Oitenta", "Noventa"}
           If number Mod 10 = 0 Then
-            Return vals(CLng(number) \ 10 - 2)
+            Return vals(CLng(number) \ 10 - 2) & " "
           Else
             Return vals(CLng(number) \ 10 - 2) & " e " & ExtensoNumero(number Mod 10)
           End If
         Case 100
-          Return "Cem"
+          Return "Cem "
         Case 101 To 999
           Dim vals = New String() {"Cento", "Duzentos", "Trezentos", "Quatrocentos", "Quinhentos", "Seiscentos", "Setecentos", "Oitocentos", "Novecentos"}
           If number Mod 100 = 0 Then
@@ -439,7 +439,7 @@ Public Class clsFuncoes
         Case 1000 To 1999
           Select Case number Mod 1000
             Case 0
-              Return "Mil"
+              Return "Mil "
             Case Is <= 100
               Return "Mil e " & ExtensoNumero(number Mod 1000)
             Case Else
@@ -448,7 +448,7 @@ Public Class clsFuncoes
         Case 2000 To 999999
           Select Case number Mod 1000
             Case 0
-              Return ExtensoNumero(CLng(number) \ 1000) & "Mil"
+              Return ExtensoNumero(CLng(number) \ 1000) & "Mil "
             Case Is <= 100
               Return ExtensoNumero(CLng(number) \ 1000) & "Mil e " & ExtensoNumero(number Mod 1000)
             Case Else
@@ -457,7 +457,7 @@ Public Class clsFuncoes
         Case 1000000 To 1999999
           Select Case number Mod 1000000
             Case 0
-              Return "Um Milhão"
+              Return "Um Milhão "
             Case Is <= 100
               Return ExtensoNumero(CLng(number) \ 1000000) & "Milhão e " & ExtensoNumero(number Mod 1000000)
             Case Else
@@ -466,7 +466,7 @@ Public Class clsFuncoes
         Case 2000000 To 999999999
           Select Case number Mod 1000000
             Case 0
-              Return ExtensoNumero(CLng(number) \ 1000000) & " Milhões"
+              Return ExtensoNumero(CLng(number) \ 1000000) & "Milhões "
             Case Is <= 100
               Return ExtensoNumero(CLng(number) \ 1000000) & "Milhões e " & ExtensoNumero(number Mod 1000000)
             Case Else
@@ -475,7 +475,7 @@ Public Class clsFuncoes
         Case 1000000000 To 1999999999
           Select Case number Mod 1000000000
             Case 0
-              Return "Um Bilh" & ChrW(227) & "o"
+              Return "Um Bilh" & ChrW(227) & "o "
             Case Is <= 100
               Return ExtensoNumero(CLng(number) \ 1000000000) & "Bilh" & ChrW(227) & "o e " & ExtensoNumero(number Mod 1000000000)
             Case Else
@@ -484,7 +484,7 @@ Public Class clsFuncoes
         Case Else
           Select Case number Mod 1000000000
             Case 0
-              Return ExtensoNumero(CLng(number) \ 1000000000) & " Bilh" & ChrW(245) & "es"
+              Return ExtensoNumero(CLng(number) \ 1000000000) & "Bilh" & ChrW(245) & "es "
             Case Is <= 100
               Return ExtensoNumero(CLng(number) \ 1000000000) & "Bilh" & ChrW(245) & "es e " & ExtensoNumero(number Mod 1000000000)
             Case Else
@@ -549,7 +549,8 @@ Public Class clsFuncoes
     Dim strBuilder As StringBuilder = New StringBuilder()
 
     For Each str As String In CamposValores
-      strBuilder.Append(str(0).ToString())
+      If strBuilder.Length > 0 Then strBuilder.Append(",")
+      strBuilder.Append(str)
     Next
 
     Return "{" & strBuilder.ToString() & "}"
