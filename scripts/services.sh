@@ -32,6 +32,8 @@ for erp in torronex parse; do
   mysql -u root "renberel_$erp" < "$top/stubs/erp/$erp.sql"
 done
 
+# The code writes '' into numeric columns (new ids), as the ERP servers it was made for accept: no strict mode.
+mysql -u root -e "SET GLOBAL sql_mode='NO_ENGINE_SUBSTITUTION'"
 # The framework's own database (tests and example) and the fixed web server of clsConexao.AbrirConexaoWeb.
 mysql -u root -e "CREATE DATABASE IF NOT EXISTS renberel_framework; GRANT ALL ON \`renberel\\_%\`.* TO 'renberel'@'localhost';
   GRANT ALL ON \`renberel\\_%\`.* TO 'renberel'@'127.0.0.1'; CREATE DATABASE IF NOT EXISTS banco_web;

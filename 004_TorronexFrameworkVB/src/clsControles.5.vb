@@ -550,7 +550,7 @@ Partial Public Class clsControles
        Next
 
        'Workaround para ajustar a coluna é forçar para Fill e depois forçar para None e diminuir 17px
-       For i = 0 To UBound(colunas)
+       For i = 0 To DataGrid.Columns.Count - 1
          ' DataGridView keeps a column at least MinimumWidth wide, 5 by default, so a width field
          ' of 0 to 5 lands here. Setting Fill and then None leaves the column at its filled
          ' width, and 17 px are then taken off. For example, "Obs,TE,DV,0,L" gives a column

@@ -501,16 +501,16 @@ Partial Public Class clsControles
                 Texto += vbCrLf
             Next
 
-            ' Texto always contains at least the header line break, so AbrirArquivo alone decides
-            ' whether anything is written. With False, no file is created.
-            If Texto <> "" And AbrirArquivo Then
+            ' Texto always contains at least the header line break, so the report is always written;
+            ' AbrirArquivo decides whether it is then opened.
+            If Texto <> "" Then
                 ' The file is opened in append mode, so a report is added after any earlier
                 ' content in the same file.
                 Using sw As System.IO.StreamWriter = New System.IO.StreamWriter(PathFileName, True)
                     sw.WriteLine(Texto)
                 End Using
 
-                Process.Start(PathFileName)
+                If AbrirArquivo Then Process.Start(PathFileName)
             End If
         End Sub
 

@@ -1,0 +1,279 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Torronex.FrameworkVB
+Imports Xunit
+
+''' <summary>
+''' The framework's form and control helpers on real forms under Xvfb (MariaDB's renberel_framework
+''' for the data-bound ones).
+''' </summary>
+Public Class ControlesTests
+    Private ReadOnly Controles As New clsControles
+
+    Private Shared Function Conectar() As clsConexao
+        Dim conexao As New clsConexao
+        Assert.True(conexao.AbrirConexao("127.0.0.1", 3306, "renberel_framework", "renberel", "renberel"))
+        conexao.ExecutarSQL("DROP TABLE IF EXISTS clientes")
+        conexao.ExecutarSQL("CREATE TABLE clientes (Id INT AUTO_INCREMENT PRIMARY KEY, Nome VARCHAR(60) NOT NULL DEFAULT '', Ativo TINYINT NOT NULL DEFAULT 0, Limite DECIMAL(12,2) NOT NULL DEFAULT 0, Vip TINYINT NOT NULL DEFAULT 0, Email TINYINT NOT NULL DEFAULT 0)")
+        conexao.ExecutarSQL("INSERT INTO clientes (Nome, Ativo, Limite) VALUES ('Ana', 1, 100.50), ('Bruno', 0, 20)")
+        Return conexao
+    End Function
+
+    Private Shared Function Mostrar(ParamArray controles() As Control) As Form
+        Dim form As New Form With {.Width = 500, .Height = 400, .StartPosition = FormStartPosition.Manual, .Location = New Point(100, 100)}
+        form.Controls.AddRange(controles)
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    <Fact>
+    Public Sub FieldRulesPutButtonsAndTheCalendarFillsTheDate()
+        Dim data As New MaskedTextBox With {.Name = "DataInicio", .Mask = "00/00/0000", .Location = New Point(10, 10), .Width = 120}
+        Dim cep As New MaskedTextBox With {.Name = "CEP", .Mask = "00000-000", .Location = New Point(10, 40)}
+        Dim pasta As New TextBox With {.Name = "Pasta", .Location = New Point(10, 70), .Text = "/tmp"}
+        Using form = Mostrar(data, cep, pasta), caixa As New CaixaDeMensagem()
+            Controles.AdicionarRegrasFormulario(form, "DataInicio")
+            Assert.Equal(Color.FromArgb(255, 255, 200), data.BackColor)
+            Assert.Equal(Date.Today.ToString("dd/MM/yyyy"), data.Text)
+            Assert.Equal("Data", data.Controls(0).Name)
+            Assert.Equal("CEP", cep.Controls(0).Tag)
+            Controles.AdicionarRegrasFormulario(form)
+            Assert.Equal(1, data.Controls.Count)
+
+            ' The calendar opens under the field and its choice fills it as dd/MM/yyyy.
+            Dim local As Point
+            caixa.QuandoAbrir("FormCalendario", Sub(f)
+                                                    local = f.Location
+                                                    Dim calendario = f.Controls.OfType(Of MonthCalendar)().Single()
+                                                    ListaErpTests.Disparar(calendario, "DateSelected", New DateRangeEventArgs(#2/3/2025#, #2/3/2025#))
+                                                End Sub)
+            CType(data.Controls(0), Button).PerformClick()
+            Assert.Equal("03/02/2025", data.Text)
+            Assert.Equal(data.PointToScreen(Point.Empty) + New Size(-4, 20), local)
+            caixa.QuandoAbrir("FormCalendario", Sub(f) f.Close())
+            CType(data.Controls(0), Button).PerformClick()
+            Assert.Equal("03/02/2025", data.Text)
+
+            ' The folder button opens clsComputer's folder dialog; cancelling keeps the text.
+            Controles.AdicionarRegra(form, pasta, "Diretorio", True)
+            Dim titulo As String = Nothing
+            caixa.QuandoAbrir("DialogForm", Sub(f)
+                                                titulo = f.Text
+                                                f.DialogResult = DialogResult.Cancel
+                                            End Sub)
+            CType(pasta.Controls(0), Button).PerformClick()
+            Assert.NotNull(titulo)
+            Assert.Equal("/tmp", pasta.Text)
+
+            Controles.DisableVisualStyles(cep)
+            Assert.True(Controles.TextBox.MaskValidarData(data))
+            cep.Text = "01310100"
+            Assert.Equal("01310100", Controles.TextBox.MaskRawText(cep))
+            Assert.True(Controles.TextBox.MaskValidar(cep))
+            Assert.False(Controles.TextBox.ValidarDatas("10/01/2025", "01/01/2025"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormBindingLinksSavesClearsAndMemorizes()
+        Dim conexao = Conectar()
+        Dim id As New TextBox With {.Name = "Id"}
+        Dim nome As New TextBox With {.Name = "Nome", .Location = New Point(10, 30)}
+        Dim ativo As New CheckBox With {.Name = "Ativo", .Location = New Point(10, 60)}
+        Dim limite As New TextBox With {.Name = "Limite", .Tag = "$", .Location = New Point(10, 90)}
+        Using form = Mostrar(id, nome, ativo, limite), caixa As New CaixaDeMensagem()
+            Controles.Forms.MarcarCamposObrigatorios(form, "nome")
+            Assert.False(Controles.Forms.ValidarCamposObrigatorios(form, CType(Nothing, TextBox)))
+            Assert.Equal("O Campo [Nome] é obrigatório!", caixa.Textos.Last())
+
+            ' The user types the code; the row fills the other fields and locks the code.
+            id.Text = "1"
+            Assert.True(Controles.Forms.LinkarDados(form, conexao, "SELECT * FROM clientes WHERE Id=1", "Id"))
+            Assert.Equal({"Ana", "100,50"}, {nome.Text, limite.Text})
+            Assert.True(ativo.Checked)
+            Assert.False(id.Enabled)
+
+            ' An existing row (ID field disabled) is updated.
+            nome.Text = "Ana Maria"
+            ativo.Checked = False
+            Assert.True(Controles.Forms.GravarDados(conexao, form, "clientes", id))
+            Assert.Equal("Ana Maria|0", conexao.ProcurarValorSQL("SELECT concat(Nome,'|',Ativo) FROM clientes WHERE Id=1"))
+
+            Controles.Forms.MemorizarCampos(form, id, "Nome")
+            Controles.Forms.LimparDados(form, "Id")
+            Assert.Equal("", nome.Text)
+            Controles.Forms.RecuperarCampos(form)
+            Assert.Equal("Ana Maria", nome.Text)
+
+            ' A new row: the ID field gets the new id.
+            id.Text = ""
+            id.Enabled = True
+            nome.Text = "Carla"
+            limite.Text = "7,25"
+            Assert.True(Controles.Forms.GravarDados(conexao, form, "clientes", id))
+            Assert.Equal("3", id.Text)
+            Assert.Equal("7,25", conexao.ProcurarValor("clientes", "Limite", "Id=3"))
+
+            Controles.Forms.HabDesObjetos(form, False, "Nome", "Ativo")
+            Assert.False(nome.Enabled)
+            Assert.True(limite.Enabled)
+            Controles.Forms.ExibeOcultaObjetos(form, False, "Limite")
+            Assert.False(limite.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ComboAndListBoxLoadAndSelect()
+        Dim conexao = Conectar()
+        Dim combo As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
+        Dim lista As New ListBox With {.Location = New Point(10, 40)}
+        Dim texto As New ComboBox With {.Location = New Point(10, 150)}
+        Using form = Mostrar(combo, lista, texto)
+            Controles.ComboBox.CarregarDataTab(combo, conexao, "clientes", "Id,Nome", "1=1", "2")
+            Assert.Equal("Bruno", combo.Text)
+            Assert.Equal(2, Controles.ComboBox.GetComboID(combo))
+            Controles.ComboBox.SetarComboID(combo, "1")
+            Assert.Equal("Ana", combo.Text)
+            Controles.ComboBox.CarregarTexto(texto, conexao, "SELECT Nome FROM clientes ORDER BY Nome")
+            Assert.Equal(2, texto.Items.Count)
+            Assert.Equal(1, Controles.ComboBox.SetarComboTxt(texto, "bru"))
+            Controles.ListBox.CarregarListBox(lista, conexao.AbrirSQL("SELECT Id, Nome FROM clientes ORDER BY Id"))
+            Assert.Equal(2, lista.Items.Count)
+            Assert.Equal("Ana", lista.GetItemText(lista.Items(0)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ListViewHeadersItemsSqlSortSumsIdsReportAndLog()
+        Dim conexao = Conectar()
+        Dim lista As New ListView With {.View = View.Details, .CheckBoxes = True, .Width = 400}
+        Using form = Mostrar(lista)
+            Controles.ListView.AdicionarHeader(lista, "Id,40,N", "Nome,0,S", "Limite,80,C2,R")
+            Assert.Equal(4, lista.Columns.Count)
+            ' Key and tag first, then one value a column.
+            Controles.ListView.AdicionarDados(lista, conexao, "SELECT Id, Nome, Id, Nome, Limite FROM clientes ORDER BY Id")
+            Assert.Equal(2, lista.Items.Count)
+            Assert.Equal("100,50", lista.Items(0).SubItems(3).Text)
+            Controles.ListView.AdicionaGrupo(lista, "G1", "Grupo 1")
+            Controles.ListView.AdicionarItemGrupo(lista, "G1", "k3", "", "3", "Carlos", "5")
+            Assert.Equal("G1", lista.Items(2).Group.Name)
+            Assert.Equal(125.5, Controles.ListView.SomarColuna(lista, 3))
+
+            Controles.ListView.OrdenarListView(lista, 2, SortOrder.Descending)
+            Assert.Equal("Carlos", lista.Items(0).SubItems(2).Text)
+            lista.Items(0).Checked = True
+            lista.Items(2).Checked = True
+            Assert.Equal(105.5, Controles.ListView.SomarColuna(lista, 3, True))
+            Assert.Equal("3,1", Controles.ListView.MontaArrayIDs(lista, 1))
+
+            Dim arquivo = Path.Combine(Path.GetTempPath(), "lv" & Guid.NewGuid().ToString("N") & ".txt")
+            Controles.ListView.GerarRelatorioTXT(lista, arquivo, False)
+            Assert.Contains("Carlos", File.ReadAllText(arquivo))
+
+            Controles.ListView.MontarListaLog(lista)
+            Controles.ListView.AdicionarItemListaLog(lista, "Importação", "Ok")
+            Assert.Equal(1, lista.Items.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DataGridHeadersRowsLinkedSumsAndSearch()
+        Dim conexao = Conectar()
+        Dim grade As New DataGridView With {.Width = 400, .AllowUserToAddRows = False}
+        Using form = Mostrar(grade), caixa As New CaixaDeMensagem()
+            ' A spec of a kind that adds no column ("OC") leaves the others in place.
+            Controles.DataGrid.AdicionarHeader(grade, "Situacao,OC", "Campo,TB,TX,100,L", "Descricao,TB,TX,120,L", "Valor,TE,TX,150,L")
+            Assert.Empty(caixa.Textos)
+            Assert.Equal(3, grade.Columns.Count)
+            Controles.DataGrid.AdicionarLinha(grade, "Nome", "Nome", "Nome do cliente", "TE|TX|")
+            Controles.DataGrid.AdicionarLinha(grade, "Limite", "Limite", "Limite", "TE|N2|")
+            Controles.DataGrid.LinkarDados(grade, conexao.AbrirSQL("SELECT * FROM clientes WHERE Id=2"))
+            Assert.Equal("Bruno", Controles.DataGrid.BuscarValor(grade, "Nome"))
+            Assert.Equal("nada", Controles.DataGrid.BuscarValor(grade, "Outro", "nada"))
+
+            grade.Rows(0).Cells(2).Value = "Bruna"
+            Assert.True(Controles.DataGrid.GravarDadosRow(grade, conexao, "clientes", "Id=2"))
+            Assert.Equal("Bruna", conexao.ProcurarValor("clientes", "Nome", "Id=2"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TreeViewLinkedSavedAndJson()
+        Dim conexao = Conectar()
+        Dim arvore As New TreeView With {.CheckBoxes = True}
+        Using form = Mostrar(arvore)
+            Dim pai = arvore.Nodes.Add("Permissoes", "Permissões")
+            pai.Nodes.Add("Vip", "Cliente VIP")
+            pai.Nodes.Add("Email", "Recebe e-mail")
+            conexao.ExecutarSQL("UPDATE clientes SET Vip=1 WHERE Id=1")
+            Controles.TreeView.LinkarDados(arvore, conexao.AbrirSQL("SELECT Vip, Email FROM clientes WHERE Id=1"))
+            Assert.True(pai.Nodes("Vip").Checked)
+            Assert.False(pai.Nodes("Email").Checked)
+            pai.Nodes("Email").Checked = True
+            Controles.TreeView.GravarDados(arvore, conexao, "clientes", "Id=1")
+            Assert.Equal("11", conexao.ProcurarValorSQL("SELECT concat(Vip, Email) FROM clientes WHERE Id=1"))
+
+            Dim json As New TreeView
+            Controles.TreeView.LoadJsonToTreeView(json, "{""pedido"":{""id"":7,""itens"":[""a"",""b""]}}")
+            Assert.Equal("JSON", json.Nodes(0).Text)
+            Assert.Equal("id: 7", json.Nodes(0).Nodes(0).Nodes(0).Text)
+            Assert.Equal("[1]: b", json.Nodes(0).Nodes(0).Nodes(1).Nodes(1).Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TableLayoutTotalsAndSql()
+        Dim tabela As New TableLayoutPanel With {.ColumnCount = 3, .RowCount = 2}
+        Dim auto As New TableLayoutPanel With {.ColumnCount = 2, .RowCount = 4, .Top = 100}
+        Using form = Mostrar(tabela, auto)
+            Controles.TableLayout.MontarTableTotal(tabela, "", 0, "TOTAL.ITENS,Itens,0", "VALOR,1")
+            Assert.Equal({"LbTOTALITENS", "TOTALITENS", "LbVALOR", "VALOR"}, tabela.Controls.Cast(Of Control).Select(Function(c) c.Name).ToArray())
+            Assert.Equal("Itens", tabela.Controls("LbTOTALITENS").Text)
+            Assert.Equal(1, tabela.GetColumn(tabela.Controls("VALOR")))
+
+            Controles.TableLayout.MontarTableTotalAuto(auto, "", 0, 0, "Desconto$,Desconto", "Frete$,Frete", "Total")
+            Assert.Equal(Color.Red, auto.Controls("Frete").ForeColor)
+            Assert.Equal(2, auto.GetRow(auto.Controls("LbTotal")))
+            auto.Controls("Desconto").Text = "1,5"
+            Assert.Equal("Desconto='1.5',Frete='0.00',Total='0.00'", Controles.TableLayout.MontarSQL(auto))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MenuPanelBuildsButtonsAndMarksTheChosenOne()
+        Dim painel As New Panel With {.Width = 300, .Height = 40}
+        Using form = Mostrar(painel)
+            Dim menu As New clsMenuPainel
+            menu.ConfigMenu(Color.Navy, Color.Orange, Color.White, Nothing)
+            menu.MontarMenu(painel, Nothing, "Horizontal", "BtnInicio,Início,30,80", "BtnVendas,Vendas,30,90")
+            Dim botoes = painel.Controls.OfType(Of Button)().ToList()
+            Assert.Equal({"BtnInicio", "BtnVendas"}, botoes.Select(Function(b) b.Name).ToArray())
+            Assert.Equal(80, botoes(1).Left)
+            botoes(1).PerformClick()
+            Assert.Equal(Color.Orange, botoes(1).BackColor)
+            Assert.Equal(Color.Navy, botoes(0).BackColor)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DialogBoxGroupHighlightAndPanelMessage()
+        Using caixa As New CaixaDeMensagem()
+            caixa.QuandoAbrir("Form", Sub(f) f.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Não").PerformClick())
+            Assert.Equal(DialogResult.No, Controles.MyMessageBox.DialogBox("Continuar?", "Pergunta"))
+        End Using
+        Dim grupo As New GroupBox
+        Dim a As New RadioButton With {.Checked = True}
+        Dim outro As New RadioButton With {.Top = 30}
+        grupo.Controls.AddRange({a, outro})
+        Dim painel As New Panel With {.Visible = False, .Top = 200}
+        Using form = Mostrar(grupo, painel)
+            Controles.GroupBox.DestacarSelecao(grupo)
+            Assert.Equal({Color.Blue, Color.Black}, {a.ForeColor, outro.ForeColor})
+            Controles.Panel.ExibirMensagem(painel, "Falhou", "Error")
+            Assert.True(painel.Visible)
+            Assert.Equal(Color.MistyRose, painel.BackColor)
+            Assert.Equal("Falhou", painel.Controls(0).Text)
+        End Using
+    End Sub
+End Class
