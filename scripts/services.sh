@@ -10,6 +10,10 @@ command -v mysqld >/dev/null || need+=(mariadb-server)
 command -v pg_ctlcluster >/dev/null || need+=(postgresql)
 command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 command -v gcc >/dev/null || need+=(gcc)
+[ -d /usr/lib/python3/dist-packages/pyftpdlib ] || need+=(python3-pyftpdlib)
+command -v openssl >/dev/null || need+=(openssl)
+command -v cupsd >/dev/null || need+=(cups cups-client)
+[ -d /usr/share/ppd/cups-pdf ] || need+=(printer-driver-cups-pdf)
 locale -a 2>/dev/null | grep -qi 'pt_BR.utf8' || need+=(locales)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update -qq
@@ -47,4 +51,19 @@ for erp in sysmo superus; do
   psql_root -c "\"DROP DATABASE IF EXISTS renberel_$erp\"" -c "\"CREATE DATABASE renberel_$erp OWNER renberel\""
   PGPASSWORD=renberel psql -q -v ON_ERROR_STOP=1 -h 127.0.0.1 -U renberel -d "renberel_$erp" -f "$top/stubs/erp/$erp.sql" >/dev/null
 done
-echo "services: MariaDB and PostgreSQL up, sample ERP databases loaded"
+# CUPS with a virtual PDF printer standing in for the receipt printer (queue "Recibo", PDFs in ~/PDF).
+pgrep -x cupsd >/dev/null || service cups start >/dev/null
+for i in $(seq 30); do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 1; done
+lpstat -p Recibo >/dev/null 2>&1 || lpadmin -p Recibo -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_noopt.ppd
+
+# A certificate for the stand-in SMTP server's STARTTLS (127.0.0.1), trusted by this machine and by Mono.
+cert="$top/stubs/smtp/cert"
+if [ ! -f "$cert/servidor.pem" ]; then
+  mkdir -p "$cert"
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=127.0.0.1" -addext "subjectAltName=IP:127.0.0.1,DNS:127.0.0.1,DNS:localhost" \
+    -keyout "$cert/chave.pem" -out "$cert/servidor.pem" 2>/dev/null
+  cp "$cert/servidor.pem" /usr/local/share/ca-certificates/renberel-stubs.crt
+  update-ca-certificates >/dev/null 2>&1
+  cert-sync --quiet /etc/ssl/certs/ca-certificates.crt >/dev/null 2>&1 || true
+fi
+echo "services: MariaDB, PostgreSQL and CUPS up, sample ERP databases loaded"

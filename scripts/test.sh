@@ -9,7 +9,7 @@ runner=$(ls -d "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2
 cd "$top/tests/bin/Debug/net48"
 set +e
 MONO_IOMAP=all LANG=pt_BR.UTF-8 timeout 1800 xvfb-run -a -s "-screen 0 1280x800x24" \
-  mono "$runner" Tests.dll -noshadow "$@" 2>&1 | tee /tmp/renberel-tests.log
+  mono --debug "$runner" Tests.dll -noshadow "$@" 2>&1 | tee /tmp/renberel-tests.log
 rc=${PIPESTATUS[0]}
 set -e
 summary=$(grep -a "Tests  Total:" /tmp/renberel-tests.log | tail -1)

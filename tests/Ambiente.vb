@@ -22,14 +22,17 @@ Public Module Ambiente
     End Sub
 
     ''' <summary>
-    ''' Starts python3 with argumentos ({0} is a free port, {1} the repository) and waits until it answers there.
+    ''' Starts Debian's python3 with argumentos ({0} is the port, a free one unless given, {1} the repository)
+    ''' and waits until it answers there.
     ''' </summary>
     Public Function IniciarServidor(argumentos As String, ByRef porta As Integer) As Process
-        Dim livre As New TcpListener(Net.IPAddress.Loopback, 0)
-        livre.Start()
-        porta = CType(livre.LocalEndpoint, Net.IPEndPoint).Port
-        livre.Stop()
-        Dim processo = Process.Start(New ProcessStartInfo("python3", String.Format(argumentos, porta, Raiz)) With {.UseShellExecute = False})
+        If porta = 0 Then
+            Dim livre As New TcpListener(Net.IPAddress.Loopback, 0)
+            livre.Start()
+            porta = CType(livre.LocalEndpoint, Net.IPEndPoint).Port
+            livre.Stop()
+        End If
+        Dim processo = Process.Start(New ProcessStartInfo("/usr/bin/python3", String.Format(argumentos, porta, Raiz)) With {.UseShellExecute = False})
         For i = 1 To 100
             Try
                 Using cliente As New TcpClient("127.0.0.1", porta)

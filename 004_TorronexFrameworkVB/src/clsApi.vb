@@ -59,7 +59,7 @@ Public Class clsApi
         Me.Authorization = authorization
     End Sub
     Public Sub ConfigureCertificado(PathFileName As String, Password As String)
-        Me.CertBase64 = PathFileName
+        Me.CertBase64 = Convert.ToBase64String(IO.File.ReadAllBytes(PathFileName))
         Me.CertPassword = Password
     End Sub
     Public Sub ConfigureAuthBasic(UserName As String, Password As String, Optional ApiBaseURL As String = "", Optional UseSSL As Boolean = True)

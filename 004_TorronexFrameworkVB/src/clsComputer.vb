@@ -288,8 +288,11 @@ Public Class clsComputer
     End Function
 
     ' Verifica se há internet /9
+    ''' <summary>Endereço consultado por VerificaConexaoInternet.</summary>
+    Public Property UrlInternet As String = "https://www.google.com.br"
+
     Public Function VerificaConexaoInternet() As Boolean
-        Dim objUrl As New System.Uri("https://www.google.com.br")
+        Dim objUrl As New System.Uri(UrlInternet)
         Dim objWebReq As System.Net.WebRequest
         Dim objResp As System.Net.WebResponse
         Try

@@ -23,6 +23,10 @@ Public Class clsEmail
     ''' before EnviarEmail_Smtp.
     ''' </summary>
     Public objEnvio As New Configuracao
+    ''' <summary>Servidor SMTP de ConfigurarAws.</summary>
+    Public Property ServidorAws As String = "email-smtp.sa-east-1.amazonaws.com"
+    ''' <summary>Endereço da API de EnviarEmail_Gun.</summary>
+    Public Property UrlMailgun As String = "https://api.mailgun.net/v3"
     Private objFuncoes As New clsFuncoes
 
 #Region "Envio Emails"
@@ -42,7 +46,7 @@ Public Class clsEmail
     End Sub
     Public Sub ConfigurarAws(Aplicacao As String)
         objEnvio = New Configuracao
-        objEnvio.HostName = "email-smtp.sa-east-1.amazonaws.com"
+        objEnvio.HostName = ServidorAws
         objEnvio.Porta = 587
         objEnvio.Usuario = "YOUR_SMTP_USERNAME"
         objEnvio.Senha = "YOUR_SMTP_PASSWORD"
@@ -162,7 +166,7 @@ Public Class clsEmail
 
     Public Function EnviarEmail_Gun(MailFrom As String, Subject As String, HtmlBody As String, MailTo As String, Optional Arquivos As String = "", Optional MailCC As String = "", Optional MailCCo As String = "", Optional Notification As Boolean = False) As Boolean
         Dim oClient As RestClient = New RestClient()
-        oClient.BaseUrl = New Uri("https://api.mailgun.net/v3")
+        oClient.BaseUrl = New Uri(UrlMailgun)
         oClient.Authenticator = New HttpBasicAuthenticator("api", "YOUR_MAILGUN_API_KEY")
         Dim oRequest As RestRequest = New RestRequest()
         ' This fills the {domain} placeholder in Resource below.

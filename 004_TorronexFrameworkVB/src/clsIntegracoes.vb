@@ -18,6 +18,14 @@ Public Class clsIntegracoes
     Private Property Senha As String
     Private Property UseSSL As Boolean
     Private Property Logotipo As String
+    ''' <summary>Endereço da API de EnviarMailGunApi.</summary>
+    Public Property UrlMailgun As String = "https://api.mailgun.net/v3"
+    ''' <summary>Servidor SMTP de EnviarMailGun.</summary>
+    Public Property ServidorMailgun As String = "smtp.mailgun.org"
+    ''' <summary>Webhook de EnviarMsgSlack.</summary>
+    Public Property UrlSlack As String = "https://hooks.slack.com/services/YOUR/SLACK/WEBHOOK"
+    ''' <summary>Gateway de EnviarSMS.</summary>
+    Public Property UrlSMS As String = "https://api.smsdev.com.br/send"
 
     Public Sub ConfiguraEmail(Smtp As String, Porta As Integer, Usuario As String, Senha As String, Optional UseSSL As Boolean = False, Optional LogotipoURL As String = "", Optional CPFCGC As String = "")
         Me.Smtp = Smtp
@@ -138,7 +146,7 @@ Public Class clsIntegracoes
     ''' Returns the raw HTTP status code, not a success flag, and does not catch exceptions.
     ''' </summary>
     Public Function EnviarMailGunApi(Subject As String, HtmlBody As String, MailFrom As String, MailTo As String, Optional ArrayArquivos As String = "", Optional MailCC As String = "", Optional MailCCo As String = "", Optional Notification As Boolean = False) As Integer
-        Dim client As New RestClient("https://api.mailgun.net/v3")
+        Dim client As New RestClient(UrlMailgun)
         client.Authenticator = New RestSharp.Authenticators.HttpBasicAuthenticator("api", "YOUR_MAILGUN_API_KEY")
         Dim request As New RestRequest
         request.AddParameter("domain", "erp-vendor.example", ParameterType.UrlSegment)
@@ -175,7 +183,7 @@ Public Class clsIntegracoes
 
     Public Sub EnviarMsgSlack(Channel As String, UserName As String, Texto As String)
         Try
-            Dim uri As String = "https://hooks.slack.com/services/YOUR/SLACK/WEBHOOK"
+            Dim uri As String = UrlSlack
             Dim req As System.Net.WebRequest = System.Net.WebRequest.Create(uri)
             req.Method = "POST"
             req.PreAuthenticate = True
@@ -269,7 +277,7 @@ Public Class clsIntegracoes
     Public Function EnviarMailGun(Subject As String, HtmlBody As String, MailFrom As String, MailTo As String, Optional Arquivos As String = "", Optional MailCC As String = "", Optional MailCCo As String = "", Optional Notification As Boolean = False) As Boolean
         ' This overwrites the SMTP settings and logo of this instance, so later EnviarEmail calls
         ' on it use them too.
-        ConfiguraEmail("smtp.mailgun.org", 587, "postmaster@erp-vendor.example", "YOUR_SMTP_PASSWORD", True, "", "")
+        ConfiguraEmail(ServidorMailgun, 587, "postmaster@erp-vendor.example", "YOUR_SMTP_PASSWORD", True, "", "")
         Return EnviarEmail(Subject, HtmlBody, MailFrom, MailTo, Arquivos, MailCC, MailCCo, Notification)
     End Function
 
@@ -277,7 +285,7 @@ Public Class clsIntegracoes
         Dim fssRequest As System.Net.WebClient = New System.Net.WebClient()
         ' The number has dots and spaces removed but is not URL-encoded, while the message is.
         ' Network errors and a reply lacking "id" or "situacao" throw to the caller.
-        Dim fssJson As String = fssRequest.DownloadString("https://api.smsdev.com.br/send?key=YOUR_SMS_API_KEY&type=9&number=" & objFuncoes.RetiraEspacos(objFuncoes.RetiraPontos(Numero, False)) & "&msg=" & System.Net.WebUtility.UrlEncode(Mensagem))
+        Dim fssJson As String = fssRequest.DownloadString(UrlSMS & "?key=YOUR_SMS_API_KEY&type=9&number=" & objFuncoes.RetiraEspacos(objFuncoes.RetiraPontos(Numero, False)) & "&msg=" & System.Net.WebUtility.UrlEncode(Mensagem))
         Dim fssObjeto As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(fssJson)
         Dim fssId As String = fssObjeto("id").ToString
         Dim fssSituacao As String = fssObjeto("situacao").ToString
