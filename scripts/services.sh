@@ -55,6 +55,7 @@ done
 pgrep -x cupsd >/dev/null || service cups start >/dev/null
 for i in $(seq 30); do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 1; done
 lpstat -p Recibo >/dev/null 2>&1 || lpadmin -p Recibo -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_noopt.ppd
+lpstat -d 2>/dev/null | grep -q Recibo || lpadmin -d Recibo
 
 # A certificate for the stand-in SMTP server's STARTTLS (127.0.0.1), trusted by this machine and by Mono.
 cert="$top/stubs/smtp/cert"

@@ -108,7 +108,6 @@ Public Class FormImpressao
             Me.TamanhoTotal = yPos
             ' The whole slip is always one page.
             e.HasMorePages = False
-            Me.print1.Refresh()
         Catch ex As Exception
             AppGlobals.objFuncoes.GravarLogEx(Me.Name, "Printdoc_PrintPage", ex, False)
             Me.Close()

@@ -6,6 +6,10 @@ Namespace Integracoes.Fiscal
 Public Class Dominio
 
     Public objApi As New clsApi
+    ''' <summary>Servidor de autenticação (token).</summary>
+    Public Property UrlAutenticacao As String = "https://auth.thomsonreuters.com/oauth/token"
+    ''' <summary>Endereço dos lotes da API.</summary>
+    Public Property UrlLotes As String = "https://api.onvio.com.br/dominio/invoice/v2/batches"
     Private Property Code As String
 
     Public Sub Configurar(code As String)
@@ -27,7 +31,7 @@ Public Class Dominio
             body = "{""grant_type"": ""authorization_code"", ""redirect_uri"":""https://www.vendor.example"", ""code"":""" & Code & """}"
         End If
 
-        objApi.Execute("POST", "https://auth.thomsonreuters.com/oauth/token", body, "json")
+        objApi.Execute("POST", UrlAutenticacao, body, "json")
         If objApi.Success Then
             ' On success objApi switches to the bearer token, so EnviarArquivo and
             ' ConsultarArquivo depend on this running first.
@@ -49,7 +53,7 @@ Public Class Dominio
             objApi.AddFile("file[]", arquivo, "xml")
         Next
 
-        objApi.Execute("POST", "https://api.onvio.com.br/dominio/invoice/v2/batches", "", "form-data")
+        objApi.Execute("POST", UrlLotes, "", "form-data")
         If objApi.Success Then
             Return True
         Else
@@ -62,7 +66,7 @@ Public Class Dominio
     Public Function ConsultarArquivo(ByVal id As String) As Boolean
 
         ' id is appended raw to the path.
-        objApi.Execute("GET", "https://api.onvio.com.br/dominio/invoice/v2/batches/" & id, "", "json")
+        objApi.Execute("GET", UrlLotes & "/" & id, "", "json")
         If objApi.Success Then
             Return True
         Else
