@@ -57,13 +57,17 @@ for i in $(seq 30); do lpstat -r 2>/dev/null | grep -q "is running" && break; sl
 lpstat -p Recibo >/dev/null 2>&1 || lpadmin -p Recibo -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_noopt.ppd
 lpstat -d 2>/dev/null | grep -q Recibo || lpadmin -d Recibo
 
-# A certificate for the stand-in SMTP server's STARTTLS (127.0.0.1), trusted by this machine and by Mono.
+# A certificate for the stand-in SMTP server's STARTTLS (127.0.0.1), from a local CA that this machine and Mono trust.
 cert="$top/stubs/smtp/cert"
 if [ ! -f "$cert/servidor.pem" ]; then
   mkdir -p "$cert"
-  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=127.0.0.1" -addext "subjectAltName=IP:127.0.0.1,DNS:127.0.0.1,DNS:localhost" \
-    -keyout "$cert/chave.pem" -out "$cert/servidor.pem" 2>/dev/null
-  cp "$cert/servidor.pem" /usr/local/share/ca-certificates/renberel-stubs.crt
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=RenbeRel stubs CA $(date +%s%N)" -keyout "$cert/ca.key" -out "$cert/ca.pem" 2>/dev/null
+  openssl req -newkey rsa:2048 -nodes -subj "/CN=localhost" -keyout "$cert/chave.pem" -out "$cert/pedido.csr" 2>/dev/null
+  printf "subjectAltName=IP:127.0.0.1,DNS:127.0.0.1,DNS:localhost\nbasicConstraints=CA:FALSE\nextendedKeyUsage=serverAuth\n" > "$cert/ext.cnf"
+  openssl x509 -req -in "$cert/pedido.csr" -CA "$cert/ca.pem" -CAkey "$cert/ca.key" -CAcreateserial -days 3650 \
+    -extfile "$cert/ext.cnf" -out "$cert/folha.pem" 2>/dev/null
+  cat "$cert/folha.pem" "$cert/ca.pem" > "$cert/servidor.pem"
+  cp "$cert/ca.pem" /usr/local/share/ca-certificates/renberel-stubs.crt
   update-ca-certificates >/dev/null 2>&1
   cert-sync --quiet /etc/ssl/certs/ca-certificates.crt >/dev/null 2>&1 || true
 fi

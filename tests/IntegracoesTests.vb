@@ -105,7 +105,7 @@ Public Class IntegracoesTests
 
     <Fact>
     Public Sub EmailEveryWayReachesItsStandIn()
-        Using email As New clsEmail
+        Using caixa As New CaixaDeMensagem(), email As New clsEmail
             email.Configurar("127.0.0.1", 587, "usuario", "senha", True)
             Assert.True(email.EnviarEmail_Smtp("loja@exemplo.test", "Loja", "Pedido", email.MontarHtmlEmail("<p>Olá</p>"), "a@exemplo.test;b@exemplo.test", Anexos("um.txt", "dois.txt"), "c@exemplo.test", "d@exemplo.test"))
             email.ConfigurarAws("Torronex")
@@ -114,6 +114,7 @@ Public Class IntegracoesTests
             Assert.True(email.EnviarEmail_Smtp("loja@exemplo.test", "", "Aws", "<b>x</b>", "e@exemplo.test"))
             email.UrlMailgun = Url & "/v3"
             Assert.True(email.EnviarEmail_Gun("loja@exemplo.test", "Gun", "<p>api</p>", "f@exemplo.test", Anexos("tres.txt"), "g@exemplo.test"))
+            Assert.Empty(caixa.Textos)
         End Using
         Dim smtp = Registros("smtp.jsonl")
         Assert.Equal({"a@exemplo.test", "b@exemplo.test", "c@exemplo.test", "d@exemplo.test"}, smtp(0)("rcpt").Select(Function(r) r.ToString()).ToArray())
@@ -126,8 +127,10 @@ Public Class IntegracoesTests
 
         Dim integra As New clsIntegracoes With {.ServidorMailgun = "127.0.0.1", .UrlMailgun = Url & "/v3"}
         integra.ConfiguraEmail("127.0.0.1", 587, "u", "s", True)
-        Assert.True(integra.EnviarEmail("Integra", integra.MontarHtmlEmail("corpo"), "loja@exemplo.test;Loja", "h@exemplo.test", Anexos("quatro.txt"), "i@exemplo.test"))
-        Assert.True(integra.EnviarMailGun("Mailgun smtp", "<p/>", "loja@exemplo.test", "j@exemplo.test"))
+        Using caixa As New CaixaDeMensagem()
+            Assert.True(integra.EnviarEmail("Integra", integra.MontarHtmlEmail("corpo"), "loja@exemplo.test;Loja", "h@exemplo.test", Anexos("quatro.txt"), "i@exemplo.test"))
+            Assert.True(integra.EnviarMailGun("Mailgun smtp", "<p/>", "loja@exemplo.test", "j@exemplo.test"))
+        End Using
         Assert.Equal(200, integra.EnviarMailGunApi("Mailgun api", "<p/>", "loja@exemplo.test", "k@exemplo.test", Anexos("cinco.txt", "seis.txt")))
         smtp = Registros("smtp.jsonl")
         Assert.Equal({"h@exemplo.test", "i@exemplo.test"}, smtp(2)("rcpt").Select(Function(r) r.ToString()).ToArray())
@@ -141,7 +144,7 @@ Public Class IntegracoesTests
         Directory.CreateDirectory(logs)
         File.WriteAllText(Path.Combine(logs, "logErros.txt"), "erro")
         File.WriteAllText(Path.Combine(logs, "logApi.txt"), "api")
-        Using email As New clsEmail
+        Using caixa As New CaixaDeMensagem(), email As New clsEmail
             email.Configurar("127.0.0.1", 587, "u", "s", True)
             Assert.True(email.EnviarEmail_Logs(logs, "Loja", "loja@exemplo.test", "RenbeRel"))
         End Using
