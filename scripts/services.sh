@@ -67,6 +67,9 @@ if [ ! -f "$cert/servidor.pem" ]; then
   openssl x509 -req -in "$cert/pedido.csr" -CA "$cert/ca.pem" -CAkey "$cert/ca.key" -CAcreateserial -days 3650 \
     -extfile "$cert/ext.cnf" -out "$cert/folha.pem" 2>/dev/null
   cat "$cert/folha.pem" "$cert/ca.pem" > "$cert/servidor.pem"
+fi
+# Trust this checkout's CA (another checkout's run may have put its own in its place).
+if ! cmp -s "$cert/ca.pem" /usr/local/share/ca-certificates/renberel-stubs.crt; then
   cp "$cert/ca.pem" /usr/local/share/ca-certificates/renberel-stubs.crt
   update-ca-certificates >/dev/null 2>&1
   cert-sync --quiet /etc/ssl/certs/ca-certificates.crt >/dev/null 2>&1 || true

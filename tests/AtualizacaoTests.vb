@@ -23,7 +23,7 @@ Public Class AtualizacaoTests
             Using caixa As New CaixaDeMensagem(), form = ListaErpTests.AbrirAplicativo()
                 Application.DoEvents()
                 Assert.Empty(caixa.Textos)
-                form.MenuSobre.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Buscar Atualização").PerformClick()
+                ListaErpTests.Clicar(form.MenuSobre, "Buscar Atualização")
                 Assert.Equal({"O Aplicativo já encontra-se atualizado."}, caixa.Textos)
                 Assert.True(form.Visible)
             End Using
@@ -65,7 +65,7 @@ Public Class AtualizacaoTests
                                                versao = CType(f, WebPrint.FormSobre).LbVersao.Text
                                                f.Close()
                                            End Sub)
-            form.MenuSobre.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Sobre o Aplicativo").PerformClick()
+            ListaErpTests.Clicar(form.MenuSobre, "Sobre o Aplicativo")
             Assert.EndsWith("1.0.0.0", versao)
         End Using
     End Sub

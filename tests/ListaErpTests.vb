@@ -16,6 +16,12 @@ Public Class ListaErpTests
         Return form.Lista.Items.Cast(Of ListViewItem)().SingleOrDefault(Function(i) i.SubItems(1).Text = codigo)
     End Function
 
+    ''' <summary>Clicks the menu's item with that text, as a user does.</summary>
+    Public Shared Sub Clicar(menu As ToolStripMenuItem, texto As String)
+        menu.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = texto).PerformClick()
+        Application.DoEvents()
+    End Sub
+
     Public Shared Sub Disparar(controle As Control, evento As String, args As EventArgs)
         controle.GetType().GetMethod("On" & evento, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(controle, {args})
         Application.DoEvents()
@@ -40,8 +46,7 @@ Public Class ListaErpTests
 
             ' Store 2 through Parâmetros' file and "Atualizar Lista".
             Ambiente.EscreverIni(aplicativo, banco, porta, "2", schema)
-            form.MenuComandos.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Atualizar Lista").PerformClick()
-            Application.DoEvents()
+            Clicar(form.MenuComandos, "Atualizar Lista")
             Assert.Equal("26,50", Linha(form, "1001").SubItems(5).Text)
         End Using
     End Sub

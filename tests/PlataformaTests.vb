@@ -26,11 +26,6 @@ Public Class PlataformaTests
         Ambiente.UrlApi = "http://127.0.0.1:1/api"
     End Sub
 
-    Private Shared Sub Menu(form As RenbeRel.FormAplicativo, texto As String)
-        form.MenuComandos.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = texto).PerformClick()
-        Application.DoEvents()
-    End Sub
-
     <Fact>
     Public Sub TitleGainsCompanyNameAndStore()
         Using form = ListaErpTests.AbrirAplicativo()
@@ -69,7 +64,7 @@ Public Class PlataformaTests
                                                      Assert.Equal("2", local.Rodape.Controls("TOTAL").Text)
                                                      local.BtnCancelar.PerformClick()
                                                  End Sub)
-                Menu(form, "Listar Não Encontrados")
+                ListaErpTests.Clicar(form.MenuComandos, "Listar Não Encontrados")
                 Assert.Equal({"9001S", "9002N"}, codigos.OrderBy(Function(c) c).ToArray())
             End Using
         End Using
@@ -121,7 +116,7 @@ Public Class PlataformaTests
                                                     cadastro.Lista.Items(0).Checked = True
                                                     cadastro.BtnCadastrar.PerformClick()
                                                 End Sub)
-            Menu(form, "Cadastrar Produtos")
+            ListaErpTests.Clicar(form.MenuComandos, "Cadastrar Produtos")
             Assert.Equal("Nenhum item foi encontrado/selecionado.", caixa.Textos(0))
             Assert.Equal("Confirma cadastramento de produtos no DeliveryVIP?", caixa.Textos(1))
             Assert.StartsWith("Cadastro efetuado com sucesso.", caixa.Textos(2))

@@ -89,9 +89,8 @@ Public Class TelaTests
     Public Sub SairAsksBeforeClosingAndFecharCloses()
         Ambiente.EscreverIni("torronex", "renberel_torronex", "3306", "1")
         Using form = ListaErpTests.AbrirAplicativo()
-            Dim sair = form.MenuComandos.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Sair do Aplicativo")
             Using caixa As New CaixaDeMensagem(DialogResult.No)
-                sair.PerformClick()
+                ListaErpTests.Clicar(form.MenuComandos, "Sair do Aplicativo")
                 Assert.Equal({"Confirma saída do Aplicativo?"}, caixa.Textos)
             End Using
             Assert.True(form.Visible)
