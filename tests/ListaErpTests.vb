@@ -33,9 +33,10 @@ Public Class ListaErpTests
     <InlineData("sysmo", "renberel_sysmo", "5432", "sysmo", "1002", "", "Mercearia")>
     <InlineData("superus", "superus", "5432", "renberel_superus", "1002", "", "MERCEARIA")>
     Public Sub RefreshListsTheChosenStoreFromEachErp(aplicativo As String, banco As String, porta As String, schema As String, codigo As String, ean As String, categoria As String)
-        File.Delete(Path.Combine(Ambiente.PastaPrograma, "ListaProdutos.json"))
+        ' A platform list that holds 1001 only: every other row is not found there.
+        File.WriteAllText(Path.Combine(Ambiente.PastaPrograma, "ListaProdutos.json"), "[{""external_code"":""1001"",""price"":25.90,""paused"":false}]")
         Ambiente.EscreverIni(aplicativo, banco, porta, "1", schema)
-        Using form = AbrirAplicativo()
+        Using form = AbrirAplicativo(), caixa As New CaixaDeMensagem()
             ' The torronex sample's Bazar group is not sent to the web: 5 of its 6 products.
             Assert.Equal(5, form.Lista.Items.Count)
             Dim feijao = Linha(form, "1002")
@@ -43,6 +44,17 @@ Public Class ListaErpTests
             Assert.Equal("7,99", feijao.SubItems(6).Text)
             Assert.Equal(ean, Linha(form, codigo).SubItems(2).Text)
             Assert.Equal(categoria, Linha(form, codigo).SubItems(4).Text)
+            Assert.Equal({"", "C"}, {Linha(form, "1004").SubItems(9).Text, Linha(form, "1004").SubItems(10).Text})
+            Assert.Equal("4", form.Rodape.Controls("NACHOUDELIVERY").Text)
+            Dim oferecidos As String() = Nothing
+            caixa.QuandoAbrir("FormNEDelivery", Sub(f)
+                                                    Dim cadastro = CType(f, RenbeRel.FormNEDelivery)
+                                                    oferecidos = cadastro.Lista.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+                                                    cadastro.BtnCancelar.PerformClick()
+                                                End Sub)
+            Clicar(form.MenuComandos, "Cadastrar Produtos")
+            Assert.Contains("1004", oferecidos)
+            Assert.Empty(caixa.Textos)
 
             ' Store 2 through Parâmetros' file and "Atualizar Lista".
             Ambiente.EscreverIni(aplicativo, banco, porta, "2", schema)

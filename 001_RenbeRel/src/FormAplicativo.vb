@@ -143,7 +143,7 @@ Public Class FormAplicativo
 
                     Dim reader As NpgsqlDataReader = command.ExecuteReader()
                     While reader.Read()
-                        AppGlobals.objControles.ListView.AdicionarItem(Lista, "", "", {CStr(reader("codigoproduto")), "", CStr(reader("descricaoproduto")), CStr(reader("descricaocategoria")), CStr(reader("precoatual")), CStr(reader("precopromocao")), CStr(0), CStr(reader("estoqueatual")), "N", "", ""})
+                        AppGlobals.objControles.ListView.AdicionarItem(Lista, "", "", {CStr(reader("codigoproduto")), "", CStr(reader("descricaoproduto")), CStr(reader("descricaocategoria")), CStr(reader("precoatual")), CStr(reader("precopromocao")), CStr(0), CStr(reader("estoqueatual")), "", ""})
                     End While
                     connection.Close()
                 End If
@@ -159,7 +159,7 @@ Public Class FormAplicativo
                     Dim command As New OracleCommand("SELECT * FROM " & AppGlobals.objParametros.Banco & ".VI_SICON_DELIVERY_PRODUTOS WHERE Loja=" & CStr(CodLoja) & " ORDER BY Loja", connection)
                     Dim reader As OracleDataReader = command.ExecuteReader()
                     While reader.Read()
-                        AppGlobals.objControles.ListView.AdicionarItem(Lista, "", "", {CStr(reader("CODIGO")), "", CStr(reader("NOME")), CStr(reader("GRUPO")), CStr(reader("PRECOVENDA")), CStr(reader("PROMOCAO")), CStr(0), CStr(reader("ESTOQUE")), "N", "", ""})
+                        AppGlobals.objControles.ListView.AdicionarItem(Lista, "", "", {CStr(reader("CODIGO")), "", CStr(reader("NOME")), CStr(reader("GRUPO")), CStr(reader("PRECOVENDA")), CStr(reader("PROMOCAO")), CStr(0), CStr(reader("ESTOQUE")), "", ""})
                     End While
                     connection.Close()
                 End If
