@@ -79,6 +79,7 @@ Public Class ConexaoTests
         ' A failing command throws; a failing query returns Nothing and keeps the error.
         Assert.ThrowsAny(Of Exception)(Sub() conexao.ExecutarSQL("INSERT INTO nao_existe VALUES (1)"))
         Using caixa As New CaixaDeMensagem()
+            Assert.Equal(2, conexao.AbrirDataTable("pessoas").Rows.Count)
             Assert.Null(conexao.AbrirSQL("SELECT * FROM nao_existe"))
             Assert.Contains("nao_existe", caixa.Textos.Single())
         End Using

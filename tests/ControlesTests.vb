@@ -188,13 +188,19 @@ Public Class ControlesTests
             Assert.Equal(3, grade.Columns.Count)
             Controles.DataGrid.AdicionarLinha(grade, "Nome", "Nome", "Nome do cliente", "TE|TX|")
             Controles.DataGrid.AdicionarLinha(grade, "Limite", "Limite", "Limite", "TE|N2|")
+            Controles.DataGrid.AdicionarLinha(grade, "Desde", "Desde", "Cliente desde", "TE|DT|")
+            conexao.ExecutarSQL("ALTER TABLE clientes ADD Desde DATE")
+            conexao.ExecutarSQL("UPDATE clientes SET Desde='2024-03-15' WHERE Id=2")
             Controles.DataGrid.LinkarDados(grade, conexao.AbrirSQL("SELECT * FROM clientes WHERE Id=2"))
+            Assert.Equal("15/03/2024", grade.Rows(2).Cells(2).Value)
             Assert.Equal("Bruno", Controles.DataGrid.BuscarValor(grade, "Nome"))
             Assert.Equal("nada", Controles.DataGrid.BuscarValor(grade, "Outro", "nada"))
 
             grade.Rows(0).Cells(2).Value = "Bruna"
             Assert.True(Controles.DataGrid.GravarDadosRow(grade, conexao, "clientes", "Id=2"))
             Assert.Equal("Bruna", conexao.ProcurarValor("clientes", "Nome", "Id=2"))
+            Assert.Equal(#3/15/2024#, CDate(conexao.ProcurarValorSQL("SELECT Desde FROM clientes WHERE Id=2")))
+            Assert.Empty(caixa.Textos)
         End Using
     End Sub
 

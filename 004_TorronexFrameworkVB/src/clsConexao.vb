@@ -296,7 +296,7 @@ Public Class clsConexao
                 SQLQuery = SQLQuery & " WHERE " & Condicao
             End If
 
-            If Campos = "*" And Order = "" Then
+            If Campos <> "*" And Order = "" Then
                 SQLQuery = SQLQuery & " ORDER BY " & Campos
             End If
 

@@ -92,7 +92,7 @@ Partial Public Class clsControles
                         i += 1
                     Next
                 ElseIf AtributoValor = "DT" Then
-                    If Valor <> "" And IsDate(Valor) Then
+                    If IsDate(Valor) Then
                         celula.Value = Format(CDate(Valor), "dd/MM/yyyy")
                     End If
                 ElseIf AtributoValor = "RG" Then
