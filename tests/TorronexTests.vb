@@ -93,6 +93,7 @@ Public Class TorronexTests
             Assert.Equal(1, daruma.Daruma_IniciaPorta("COM1"))
             daruma.Daruma_ImprimirTexto("AB", True)
             daruma.Daruma_AcionaGaveta()
+            Assert.Equal(1, daruma.Daruma_ImprimeCodBarrasFiscal("7891000000028"))
             Dim elgin As New ElginNF
             Assert.Equal(0, elgin.AbrirPorta("Elgin i9", "USB"))
             elgin.Elgin_ImprimirTexto("Total", True)
@@ -105,6 +106,7 @@ Public Class TorronexTests
             Assert.Contains(linhas, Function(l) l.StartsWith("MP2032: ImprimeCodigoQRCODE") AndAlso l.EndsWith("https://exemplo.test"))
             Assert.Contains("MP2032: ComandoTX 3 " & Chr(27) & "v" & Chr(140), linhas)
             Assert.Contains("DarumaFrameWork: iImprimirTexto_DUAL 9 <b>AB</b>", linhas)
+            Assert.Contains("DarumaFrameWork: iImprimirCodigoBarras_ECF CODE39 2 50 1 7891000000028 H ", linhas)
             Assert.Contains(linhas, Function(l) l.StartsWith("DarumaFrameWork: iAcionarGaveta_DUAL") OrElse l.StartsWith("DarumaFrameWork: eAbrirGaveta"))
             Assert.Contains("HprtPrinter: PrtPrinterCreator i9", linhas)
             Assert.Contains(linhas, Function(l) l.StartsWith("HprtPrinter: PrtPrintText alinhamento=0 atributo=3 tamanho=0 Total"))

@@ -8,6 +8,10 @@ int eFecharSerial_Daruma(void) { return anotar(1, D, "eFecharSerial"); }
 int iAcionarGaveta_DUAL_DarumaFramework(void) { return anotar(1, D, "iAcionarGaveta_DUAL"); }
 int iConfigurarGuilhotina_DUAL_DarumaFramework(int habilitar, int linhas) { return anotar(1, D, "iConfigurarGuilhotina_DUAL %d %d", habilitar, linhas); }
 int iImprimirBMP_DUAL_DarumaFramework(char *caminho) { return anotar(1, D, "iImprimirBMP_DUAL %s", um_por_caractere(caminho)); }
+int iImprimirCodigoBarras_ECF_Daruma(char *tipo, char *largura, char *altura, char *imprimir_texto, char *codigo, char *orientacao, char *texto_livre) {
+    return anotar(1, D, "iImprimirCodigoBarras_ECF %s %s %s %s %s %s %s", um_por_caractere(tipo), um_por_caractere(largura), um_por_caractere(altura),
+                  um_por_caractere(imprimir_texto), um_por_caractere(codigo), um_por_caractere(orientacao), um_por_caractere(texto_livre));
+}
 int iImprimirTexto_DUAL_DarumaFramework(char *texto, int tamanho) { return anotar(1, D, "iImprimirTexto_DUAL %d %s", tamanho, um_por_caractere(texto)); }
 int iRGAbrirIndice_ECF_Daruma(int indice) { return anotar(1, D, "iRGAbrirIndice_ECF %d", indice); }
 int iRGFechar_ECF_Daruma(void) { return anotar(1, D, "iRGFechar_ECF"); }

@@ -22,10 +22,10 @@ static int anotar(int retorno, const char *dll, const char *formato, ...) {
 /* Mono hands a VB "ByVal String" over as UTF-8 and copies it back after the call reading as many bytes as the string
  * has characters, which fails on a multi-byte character. um_por_caractere() keeps a copy for the log line and leaves the buffer
  * with one byte per character ('?' for each non-ASCII one), so the copy-back works. */
-static char copias[4][8192];
+static char copias[8][8192];
 static int proxima;
 __attribute__((unused)) static const char *um_por_caractere(char *s) {
-    char *copia = copias[proxima++ % 4];
+    char *copia = copias[proxima++ % 8];
     snprintf(copia, sizeof copias[0], "%s", s ? s : "");
     if (s) {
         char *o = s;
