@@ -73,6 +73,18 @@ Public Class ControlesTests
             Assert.True(Controles.TextBox.MaskValidar(cep))
             Assert.False(Controles.TextBox.ValidarDatas("10/01/2025", "01/01/2025"))
         End Using
+
+        ' A function key clicks the menu item that names it, past a separator.
+        Dim arquivo As New ToolStripMenuItem("Arquivo")
+        Dim salvo = False
+        arquivo.DropDownItems.Add(New ToolStripSeparator())
+        arquivo.DropDownItems.Add("Salvar F5", Nothing, Sub(s, e) salvo = True)
+        Dim menu As New MenuStrip
+        menu.Items.Add(arquivo)
+        Using form = Mostrar(menu)
+            Assert.True(Controles.Forms.ExecutarAcaoBotoes(form, New KeyEventArgs(Keys.F5)))
+            Assert.True(salvo)
+        End Using
     End Sub
 
     <Fact>
@@ -124,6 +136,37 @@ Public Class ControlesTests
     End Sub
 
     <Fact>
+    Public Sub FormBindingColorsAndTheDefaultFlag()
+        Dim conexao = Conectar()
+        conexao.ExecutarSQL("ALTER TABLE clientes ADD ColorFundo INT, ADD Padrao TINYINT NOT NULL DEFAULT 0, ADD CEP VARCHAR(9) NOT NULL DEFAULT ''")
+        conexao.ExecutarSQL("UPDATE clientes SET ColorFundo=-16776961, Padrao=1 WHERE Id=1")
+        Dim id As New TextBox With {.Name = "Id"}
+        Dim cor As New TextBox With {.Name = "ColorFundo", .Top = 30}
+        Dim padrao As New CheckBox With {.Name = "Padrao", .Top = 60}
+        Dim cep As New MaskedTextBox With {.Name = "CEP", .Mask = "00000-000", .Top = 90}
+        Using form = Mostrar(id, cor, padrao, cep), caixa As New CaixaDeMensagem()
+            ' An ARGB integer column colours the box, both ways of linking.
+            id.Text = "1"
+            Assert.True(Controles.Forms.LinkarDados(form, conexao, "SELECT Id, ColorFundo, Padrao, CEP FROM clientes WHERE Id=1", "Id"))
+            Assert.Equal(Color.Blue.ToArgb(), cor.BackColor.ToArgb())
+            cor.BackColor = Color.White
+            Controles.Forms.LinkarDadosSQL(conexao, form, "SELECT ColorFundo FROM clientes WHERE Id=1")
+            Assert.Equal(Color.Blue.ToArgb(), cor.BackColor.ToArgb())
+            Assert.True(padrao.Checked)
+
+            ' A new default that fails its checks keeps the old one; once saved, it is the only one.
+            id.Text = ""
+            id.Enabled = True
+            cep.Text = "0131"
+            Assert.False(Controles.Forms.GravarDados(conexao, form, "clientes", id))
+            Assert.Equal("1", conexao.ProcurarValorSQL("SELECT group_concat(Id) FROM clientes WHERE Padrao=1"))
+            cep.Text = "01310100"
+            Assert.True(Controles.Forms.GravarDados(conexao, form, "clientes", id))
+            Assert.Equal("3", conexao.ProcurarValorSQL("SELECT group_concat(Id) FROM clientes WHERE Padrao=1"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ComboAndListBoxLoadAndSelect()
         Dim conexao = Conectar()
         Dim combo As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
@@ -166,6 +209,9 @@ Public Class ControlesTests
             lista.Items(2).Checked = True
             Assert.Equal(105.5, Controles.ListView.SomarColuna(lista, 3, True))
             Assert.Equal("3,1", Controles.ListView.MontaArrayIDs(lista, 1))
+            Dim filtros As New ListView With {.CheckBoxes = True}
+            filtros.Items.Add(New ListViewItem({"", "Loja", "", "c.IDLoja", "", "12"}) With {.Checked = True})
+            Assert.Equal(" and (c.IDLoja=12)", Controles.ListView.MontaIDListView2(filtros, "Loja", 1))
 
             Dim arquivo = Path.Combine(Path.GetTempPath(), "lv" & Guid.NewGuid().ToString("N") & ".txt")
             Controles.ListView.GerarRelatorioTXT(lista, arquivo, False)
@@ -196,8 +242,14 @@ Public Class ControlesTests
             Assert.Equal("Bruno", Controles.DataGrid.BuscarValor(grade, "Nome"))
             Assert.Equal("nada", Controles.DataGrid.BuscarValor(grade, "Outro", "nada"))
 
+            Dim celula As New DataGridViewCellFormattingEventArgs(2, 2, "15/03/24", GetType(String), New DataGridViewCellStyle With {.Tag = "DT"})
+            Controles.DataGrid.ValidarFormato(celula)
+            Assert.Equal("15/03/24", celula.Value)
+
+            ' The condition and a key row are both applied.
             grade.Rows(0).Cells(2).Value = "Bruna"
-            Assert.True(Controles.DataGrid.GravarDadosRow(grade, conexao, "clientes", "Id=2"))
+            Controles.DataGrid.AdicionarLinha(grade, "Chave", "Chave", "Chave", "TE|TX|Id=2").Cells(2).Style.Tag = "@="
+            Assert.True(Controles.DataGrid.GravarDadosRow(grade, conexao, "clientes", "Ativo=0"))
             Assert.Equal("Bruna", conexao.ProcurarValor("clientes", "Nome", "Id=2"))
             Assert.Equal(#3/15/2024#, CDate(conexao.ProcurarValorSQL("SELECT Desde FROM clientes WHERE Id=2")))
             Assert.Empty(caixa.Textos)

@@ -154,6 +154,7 @@ Public Class FrameworkTests
         Assert.False(f.ValidarNumero("1,5"))
         Assert.Equal(4, f.CalcularDigitoEAN13("789100000001"))
         Assert.Equal("31/12/2024", f.FormataData("2024-12-31"))
+        Assert.Equal("&lt;b&gt;Arroz &amp; Feijão&lt;/b&gt;", f.HTMLXmlEncode("<b>Arroz & Feijão</b>"))
         Assert.Equal("'20241231'", f.sqlDate("31/12/2024"))
     End Sub
 End Class

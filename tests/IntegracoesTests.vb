@@ -22,7 +22,7 @@ Public Class IntegracoesTests
     Public Sub New()
         Directory.CreateDirectory(Pasta)
         Dim porta As Integer
-        Servicos = Ambiente.IniciarServidor("""{1}/stubs/servicos/servidor.py"" --porta {0} --pasta """ & Pasta & """", porta)
+        Servicos = Ambiente.IniciarServidor("""{1}/stubs/servicos/servidor.py"" --porta {0} --pasta """ & Pasta & """ --segredo ""segredo+teste&1=""", porta)
         Url = $"http://127.0.0.1:{porta}"
         Smtp = Ambiente.IniciarServidor("""{1}/stubs/smtp/servidor.py"" --pasta """ & Pasta & """ --certificado ""{1}/stubs/smtp/cert/servidor.pem"" --chave ""{1}/stubs/smtp/cert/chave.pem"" --porta {0}", PortaSmtp)
     End Sub
@@ -89,14 +89,14 @@ Public Class IntegracoesTests
         Assert.False(api.ConfigureOAuth2("/oauth/token", "cliente-teste", "errado").Result)
         Assert.False(api.Execute("GET", "/protegido"))
         Assert.Equal(401, api.StatusCode)
-        Assert.True(api.ConfigureOAuth2("/oauth/token", "cliente-teste", "segredo-teste").Result)
+        Assert.True(api.ConfigureOAuth2("/oauth/token", "cliente-teste", "segredo+teste&1=").Result)
         Assert.True(api.Execute("GET", "/protegido"))
         Assert.True(CBool(api.ExecuteAsync("POST", "/protegido").Result))
         Assert.Equal("POST", JObject.Parse(api.Conteudo)("method").ToString())
 
         ' Tokens in a reply are captured, and a bearer authorization follows the new one.
         Dim anterior = api.Access_Token
-        Assert.True(api.Execute("POST", "/oauth/token", "grant_type=client_credentials&client_id=cliente-teste&client_secret=segredo-teste", "form"))
+        Assert.True(api.Execute("POST", "/oauth/token", "grant_type=client_credentials&client_id=cliente-teste&client_secret=segredo%2Bteste%261%3D", "form"))
         Assert.NotEqual(anterior, api.Access_Token)
         Assert.Equal(32, api.Refresh_Token.Length)
         Assert.Equal(3600, api.ExpiresIn)
@@ -156,6 +156,12 @@ Public Class IntegracoesTests
         Assert.True(integra.EnviarEmailLogs(logs, "Loja", "loja@exemplo.test", "RenbeRel"))
         Assert.Empty(Directory.GetFiles(logs, "log*.txt"))
         Assert.Equal("logSistema.txt", Registros("mail.jsonl").Single()("attachments")(0)("filename").ToString())
+
+        ' A send that the mail API refuses keeps the logs.
+        File.WriteAllText(Path.Combine(logs, "logSistema.txt"), "sistema")
+        integra.UrlMailgun = Url & "/nada"
+        Assert.False(integra.EnviarEmailLogs(logs, "Loja", "loja@exemplo.test", "RenbeRel"))
+        Assert.Single(Directory.GetFiles(logs, "log*.txt"))
     End Sub
 
     <Fact>

@@ -286,7 +286,7 @@ Public Class clsApi
         request.RequestFormat = DataFormat.Json
 
         request.AddHeader("content-type", "application/x-www-form-urlencoded")
-        request.AddParameter("application/x-www-form-urlencoded", String.Format("grant_type=client_credentials&client_id={0}&client_secret={1}", client_id, client_secret), "application/json", ParameterType.RequestBody)
+        request.AddParameter("application/x-www-form-urlencoded", String.Format("grant_type=client_credentials&client_id={0}&client_secret={1}", Uri.EscapeDataString(client_id), Uri.EscapeDataString(client_secret)), "application/json", ParameterType.RequestBody)
         request.Method = Method.POST
 
         ' The access token is taken from the first key named accesstoken or access_token. It then

@@ -209,6 +209,7 @@ Public Class clsArquivos
     Public Function ContaLinhasArquivo(Arquivo As String) As Integer
         Dim reader As New StreamReader(Arquivo)
         Dim content As String = reader.ReadToEnd()
+        reader.Close()
 
         'split the file 
         Dim data() As String = content.Split(ControlChars.Lf)

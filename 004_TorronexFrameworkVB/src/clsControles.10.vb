@@ -70,11 +70,11 @@ Partial Public Class clsControles
                             ' holds a plain number with no "-" or ".".
                             If InStr(Item.SubItems(3).Text, "Status") = 0 And (InStr(Item.SubItems(5).Text, "-") > 0 Or InStr(Item.SubItems(5).Text, ".") > 0 Or objValidacoes.ValidarNumero(Item.SubItems(5).Text) = False) Then
                                 ' The field name comes from subitem 3 with "2." turned into ".";
-                                ' the value is the text of subitem 5 before its first "-", e.g.
-                                ' "12-Loja" gives 12.
-                                MontaIDListView2 = MontaIDListView2 & Replace(Item.SubItems(3).Text, "2.", ".") & "='" & Left(Item.SubItems(5).Text, InStr(1, Item.SubItems(5).Text, "-") - 1) & "'"
+                                ' the value is the text of subitem 5 before its first "-", or all
+                                ' of it when it has none, e.g. "12-Loja" gives 12.
+                                MontaIDListView2 = MontaIDListView2 & Replace(Item.SubItems(3).Text, "2.", ".") & "='" & Left(Item.SubItems(5).Text, InStr(1, Item.SubItems(5).Text & "-", "-") - 1) & "'"
                             Else
-                                MontaIDListView2 = MontaIDListView2 & Replace(Item.SubItems(3).Text, "2.", ".") & "=" & Left(Item.SubItems(5).Text, InStr(1, Item.SubItems(5).Text, "-") - 1)
+                                MontaIDListView2 = MontaIDListView2 & Replace(Item.SubItems(3).Text, "2.", ".") & "=" & Left(Item.SubItems(5).Text, InStr(1, Item.SubItems(5).Text & "-", "-") - 1)
                             End If
                         End If
                     End If

@@ -125,7 +125,8 @@ Partial Public Class clsControles
             Dim i As Integer
             If Grafico.Series.Count > 0 Then
                 For Each strCor As String In Cores
-                    Grafico.Series(i).Color = Drawing.Color.Orange
+                    If i >= Grafico.Series.Count Then Exit For
+                    Grafico.Series(i).Color = Drawing.ColorTranslator.FromHtml(strCor)
                     i += 1
                 Next
             End If

@@ -544,7 +544,7 @@ Partial Public Class clsControles
                                                 ' integer, applied as BackColor, not Text. An empty
                                                 ' value resets to white.
                                                 If InStr(ctrl.Name, "Color") Then
-                                                    If dt.Rows(0)(Nome) <> "" Then
+                                                    If dt.Rows(0)(Nome).ToString <> "" Then
                                                         ctrl.BackColor = Color.FromArgb(dt.Rows(0)(Nome))
                                                     Else
                                                         ctrl.BackColor = Color.White

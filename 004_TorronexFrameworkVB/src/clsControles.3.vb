@@ -35,7 +35,7 @@ Partial Public Class clsControles
                                                     End If
                                                 ElseIf InStr(ctrlComponente.Name, "Color") <> 0 Then
                                                     ' Holds an ARGB integer. An empty value gives white.
-                                                    ctrlComponente.BackColor = If(Linha(Campo) <> "", System.Drawing.Color.FromArgb(Linha(Campo)), System.Drawing.Color.White)
+                                                    ctrlComponente.BackColor = If(Linha(Campo).ToString <> "", System.Drawing.Color.FromArgb(Linha(Campo)), System.Drawing.Color.White)
                                                 Else
                                                     ctrlComponente.Text = Linha(Campo).ToString
                                                 End If

@@ -10,6 +10,8 @@ Partial Public Class clsControles
             Dim UpValores As String = ""
             Dim Campo As String = ""
             Dim DadosID As String
+            ' Default flags are cleared on the other records only once this one is saved.
+            Dim LimparPadroes As New List(Of String)
             If Not ValidarCamposObrigatorios(Formulario, CType(Nothing, TextBox)) Then
                 Return False
             End If
@@ -155,9 +157,9 @@ Partial Public Class clsControles
                                 UpValores = objFuncoes.Concat(UpValores, Campo & "=" & IIf(CType(Control, CheckBox).Checked, 1, 0), ",")
                                 If CType(Control, CheckBox).Checked Then
                                     If Control.Name.ToLower = "padrao" Then
-                                        Conexao.ExecutarSQL("UPDATE " & Tabela & " SET Padrao=0 WHERE Padrao=1", False)
+                                        LimparPadroes.Add("UPDATE " & Tabela & " SET Padrao=0 WHERE Padrao=1")
                                     ElseIf Control.Name.ToLower = "padraofat" Then
-                                        Conexao.ExecutarSQL("UPDATE " & Tabela & " SET PadraoFat=0 WHERE PadraoFat=1", False)
+                                        LimparPadroes.Add("UPDATE " & Tabela & " SET PadraoFat=0 WHERE PadraoFat=1")
                                     End If
                                 End If
                             Case TypeOf Control Is DateTimePicker
@@ -188,12 +190,14 @@ Partial Public Class clsControles
                         UpValores = UpValores + ",DataAlt=Now()"
                     End If
                     Conexao.ExecutarSQLEx("UPDATE " & Tabela & " SET " & UpValores & " WHERE " & DadosID & " = " & DadosVal & "", True)
+                    For Each SQLPadrao In LimparPadroes : Conexao.ExecutarSQLParam(SQLPadrao & " AND " & DadosID & "<>@ID", "@ID," & Controle.Text) : Next
                     Return True
                 ElseIf Trim(DadosID) <> "" Then
                     Conexao.ExecutarSQLEx("INSERT INTO " & Tabela & "(" & Campos & ") VALUES (" & Valores & ") ON DUPLICATE KEY UPDATE " & UpValores & "", True)
                     If Controle.Text = "" Then
                         Controle.Text = Conexao.UltimoID
                     End If
+                    For Each SQLPadrao In LimparPadroes : Conexao.ExecutarSQLParam(SQLPadrao & " AND " & DadosID & "<>@ID", "@ID," & Controle.Text) : Next
                     Controle.BackColor = Color.LightGray
                     Controle.Enabled = False
                     Return True

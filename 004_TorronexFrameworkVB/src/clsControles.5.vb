@@ -41,7 +41,7 @@ Partial Public Class clsControles
 
        ' Buttons are searched before menus, and only buttons placed directly on the form; the
        ' first match wins. Menus are searched one level deep, on the items under each top-level
-       ' entry, by Text only.
+       ' entry, by Text only; separators are skipped.
        Case "f2", "f3", "f4", "f5", "f6", "f7", "f8", "f9", "f10", "f11", "f12"
          'Procura item do Botão
          For Each Botao In Formulario.Controls.OfType(Of Button)()
@@ -56,8 +56,8 @@ Partial Public Class clsControles
 
          'Procura item do Menu
          For Each MainMenuStrip In Formulario.Controls.OfType(Of MenuStrip)()
-           For Each MenuItem As ToolStripMenuItem In MainMenuStrip.Items
-             For Each SubMenuFilho As ToolStripMenuItem In MenuItem.DropDownItems
+           For Each MenuItem As ToolStripMenuItem In MainMenuStrip.Items.OfType(Of ToolStripMenuItem)()
+             For Each SubMenuFilho As ToolStripMenuItem In MenuItem.DropDownItems.OfType(Of ToolStripMenuItem)()
                If InStr(LCase(SubMenuFilho.Text), LCase(e.KeyCode.ToString)) Then
                  SubMenuFilho.PerformClick()
                  e.SuppressKeyPress = True

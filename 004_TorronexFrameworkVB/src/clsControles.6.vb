@@ -100,9 +100,8 @@ Partial Public Class clsControles
                     End If
                 ElseIf Conteudo = "DT" Then
                     If Not IsDBNull(e.Value) Then
-                        ' The limit here is 10 characters, not the 8 used in ValidarCelulas, so an
-                        ' eight-character "dd/MM/yy" text is blanked at display time.
-                        If Not IsDate(e.Value) Or Len(e.Value) < 10 Then
+                        ' The same 8-character limit as ValidarCelulas, so its "dd/MM/yy" text is kept.
+                        If Not IsDate(e.Value) Or Len(e.Value) < 8 Then
                             e.Value = ""
                         End If
                     End If

@@ -69,7 +69,7 @@ Partial Public Class clsControles
                 End If
 
                 If updates <> "" And (Condicao <> "" Or updatesw <> "") Then
-                    Conexao.ExecutarSQLEx("UPDATE " & Tabela & " SET " & updates & " WHERE " & Condicao & updatesw, True)
+                    Conexao.ExecutarSQLEx("UPDATE " & Tabela & " SET " & updates & " WHERE " & Condicao & If(Condicao <> "" And updatesw <> "", " AND ", "") & updatesw, True)
                 End If
 
                 ' Limpar variáveis 

@@ -503,7 +503,7 @@ Public Class clsFuncoes
   Public Function HTMLXmlEncode(ConteudoXML As String) As String
     If Not String.IsNullOrEmpty(ConteudoXML) Then
 
-      ConteudoXML = ConteudoXML.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;")
+      ConteudoXML = ConteudoXML.Replace("&", "&amp;").Replace("""", "&quot;").Replace("'", "&apos;").Replace("<", "&lt;").Replace(">", "&gt;")
 
       Return ConteudoXML
     Else

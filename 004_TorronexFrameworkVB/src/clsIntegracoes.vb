@@ -126,9 +126,9 @@ Public Class clsIntegracoes
             Next
             If strArquivos <> "" Then
                 objArquivo.CompactarArquivo(IO.Path.Combine(PathLogFiles, "Logs.zip"), strArquivos, False)
-                ' Result is the HTTP status code from EnviarMailGunApi passed through CBool. The
-                ' log files are deleted only when it is True.
-                Result = CBool(EnviarMailGunApi("Arquivos de Logs - " & Empresa, MontarHtmlEmail(strMensagem, "12345678000199"), "sistemas@erp-vendor.example", "desenvolvimento@erp-vendor.example", strArquivos, "", "", False))
+                ' Result is True only when EnviarMailGunApi answers HTTP 200. The log files are
+                ' deleted only when it is True.
+                Result = (EnviarMailGunApi("Arquivos de Logs - " & Empresa, MontarHtmlEmail(strMensagem, "12345678000199"), "sistemas@erp-vendor.example", "desenvolvimento@erp-vendor.example", strArquivos, "", "", False) = 200)
                 If Result Then
                     objArquivo.DeletarArquivosDiretorio(PathLogFiles, "log*.txt")
                 End If
