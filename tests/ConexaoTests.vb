@@ -81,7 +81,10 @@ Public Class ConexaoTests
         Using caixa As New CaixaDeMensagem()
             Assert.Equal(2, conexao.AbrirDataTable("pessoas").Rows.Count)
             Assert.Null(conexao.AbrirSQL("SELECT * FROM nao_existe"))
-            Assert.Contains("nao_existe", caixa.Textos.Single())
+            Assert.Equal("", conexao.ProcurarValor("nao_existe", "Nome"))
+            Assert.Equal(0, conexao.ContaRegistros("nao_existe"))
+            Assert.Equal(3, caixa.Textos.Count)
+            Assert.All(caixa.Textos, Sub(t) Assert.Contains("nao_existe", t))
         End Using
         Assert.Contains("nao_existe", conexao.UltimoErro)
         conexao.LimparErros()

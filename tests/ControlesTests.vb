@@ -167,6 +167,38 @@ Public Class ControlesTests
     End Sub
 
     <Fact>
+    Public Sub FormBindingNullColumnsAndEmptyChoices()
+        Dim conexao = Conectar()
+        conexao.ExecutarSQL("ALTER TABLE clientes ADD Desde DATE, ADD Aviso TINYINT UNSIGNED, ADD IdVendedor INT, ADD ColorFundo VARCHAR(11) NOT NULL DEFAULT ''")
+        Dim id As New TextBox With {.Name = "Id"}
+        Dim desde As New DateTimePicker With {.Name = "Desde", .Value = #1/2/2020#, .Top = 30}
+        Dim aviso As New CheckBox With {.Name = "Aviso", .Checked = True, .Top = 60}
+        Dim vendedor As New ComboBox With {.Name = "IdVendedor", .Top = 90, .DisplayMember = "Nome", .ValueMember = "Id", .DataSource = conexao.AbrirSQL("SELECT Id, Nome FROM clientes WHERE Id=0")}
+        Dim nome As New TextBox With {.Name = "Nome", .Top = 120}
+        Dim cor As New TextBox With {.Name = "ColorFundo", .Top = 150, .BackColor = Color.White}
+        Using form = Mostrar(id, desde, aviso, vendedor, nome, cor), caixa As New CaixaDeMensagem()
+            ' Null columns leave the date as it is and the box unchecked; the fields after them are filled.
+            Controles.Forms.LinkarDadosSQL(conexao, form, "SELECT Desde, Aviso, Nome FROM clientes WHERE Id=2")
+            Assert.Equal("Bruno", nome.Text)
+            Assert.False(aviso.Checked)
+            Assert.Equal(#1/2/2020#, desde.Value.Date)
+            aviso.Checked = True
+            id.Text = "1"
+            Assert.True(Controles.Forms.LinkarDados(form, conexao.AbrirSQL("SELECT * FROM clientes WHERE Id=1", False), "Id"))
+            Assert.Equal("Ana", nome.Text)
+            Assert.False(aviso.Checked)
+
+            ' A new row with no seller chosen and a white colour.
+            id.Text = ""
+            id.Enabled = True
+            nome.Text = "Carla"
+            Assert.True(Controles.Forms.GravarDados(conexao, form, "clientes", id))
+            Assert.Equal("Carla||", conexao.ProcurarValorSQL("SELECT concat_ws('|', Nome, ifnull(IdVendedor, ''), ColorFundo) FROM clientes WHERE Id=3"))
+            Assert.Empty(caixa.Textos)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ComboAndListBoxLoadAndSelect()
         Dim conexao = Conectar()
         Dim combo As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
@@ -194,9 +226,11 @@ Public Class ControlesTests
         Using form = Mostrar(lista)
             Controles.ListView.AdicionarHeader(lista, "Id,40,N", "Nome,0,S", "Limite,80,C2,R")
             Assert.Equal(4, lista.Columns.Count)
-            ' Key and tag first, then one value a column.
+            ' Key and tag first, then one value a column; the key in the list's Tag is reselected.
+            lista.Tag = "2"
             Controles.ListView.AdicionarDados(lista, conexao, "SELECT Id, Nome, Id, Nome, Limite FROM clientes ORDER BY Id")
             Assert.Equal(2, lista.Items.Count)
+            Assert.Equal({"2"}, lista.SelectedItems.Cast(Of ListViewItem)().Select(Function(i) i.Name).ToArray())
             Assert.Equal("100,50", lista.Items(0).SubItems(3).Text)
             Controles.ListView.AdicionaGrupo(lista, "G1", "Grupo 1")
             Controles.ListView.AdicionarItemGrupo(lista, "G1", "k3", "", "3", "Carlos", "5")
@@ -212,6 +246,14 @@ Public Class ControlesTests
             Dim filtros As New ListView With {.CheckBoxes = True}
             filtros.Items.Add(New ListViewItem({"", "Loja", "", "c.IDLoja", "", "12"}) With {.Checked = True})
             Assert.Equal(" and (c.IDLoja=12)", Controles.ListView.MontaIDListView2(filtros, "Loja", 1))
+            ' Currency text passes IsNumeric but not Double.Parse: the sort keeps going.
+            Dim precos As New ListView With {.View = View.Details, .Top = 200}
+            precos.Columns.AddRange({New ColumnHeader(), New ColumnHeader()})
+            precos.Items.Add(New ListViewItem({"", "R$ 10,00"}))
+            precos.Items.Add(New ListViewItem({"", "R$ 5,00"}))
+            form.Controls.Add(precos)
+            Controles.ListView.OrdenarListView(precos, 1, SortOrder.Ascending)
+            Assert.Equal(2, precos.Items.Count)
 
             Dim arquivo = Path.Combine(Path.GetTempPath(), "lv" & Guid.NewGuid().ToString("N") & ".txt")
             Controles.ListView.GerarRelatorioTXT(lista, arquivo, False)
@@ -251,6 +293,33 @@ Public Class ControlesTests
             Controles.DataGrid.AdicionarLinha(grade, "Chave", "Chave", "Chave", "TE|TX|Id=2").Cells(2).Style.Tag = "@="
             Assert.True(Controles.DataGrid.GravarDadosRow(grade, conexao, "clientes", "Ativo=0"))
             Assert.Equal("Bruna", conexao.ProcurarValor("clientes", "Nome", "Id=2"))
+
+            ' An image row goes to the row that the key rows name.
+            conexao.ExecutarSQL("ALTER TABLE clientes ADD Foto LONGBLOB")
+            Dim foto = Path.Combine(Path.GetTempPath(), "foto" & Guid.NewGuid().ToString("N") & ".png")
+            Using imagem As New Bitmap(2, 2)
+                imagem.Save(foto, Imaging.ImageFormat.Png)
+            End Using
+            Controles.DataGrid.AdicionarLinha(grade, "Foto", "Foto", "Foto", "TE|IM|").Cells(2).Tag = foto
+            Assert.True(Controles.DataGrid.GravarDadosRow(grade, conexao, "clientes", ""))
+            Assert.Equal("2", conexao.ProcurarValorSQL("SELECT group_concat(Id) FROM clientes WHERE Foto IS NOT NULL"))
+
+            ' Memorized twice without clearing, the last value is kept.
+            Dim codigo As New TextBox With {.Enabled = False}
+            Controles.DataGrid.MemorizarCampos(grade, codigo, True, "Nome")
+            grade.Rows(0).Cells(2).Value = "Bia"
+            Controles.DataGrid.MemorizarCampos(grade, codigo, False, "Nome")
+            grade.Rows(0).Cells(2).Value = ""
+            Controles.DataGrid.RecuperarCampos(grade, True)
+            Assert.Equal("Bia", grade.Rows(0).Cells(2).Value)
+
+            ' A grid of rows keyed by its first column: the condition and the key are both applied.
+            Dim itens As New DataGridView With {.AllowUserToAddRows = False}
+            form.Controls.Add(itens)
+            Controles.DataGrid.AdicionarHeader(itens, "Id|Código,TB,N0,40,L", "Nome|Nome,TE,TX,100,L")
+            itens.Rows.Add("1", "Ana Paula")
+            Controles.DataGrid.GravarDadosGrid(itens, conexao, "clientes", "Ativo=1")
+            Assert.Equal("Ana Paula", conexao.ProcurarValor("clientes", "Nome", "Id=1"))
             Assert.Equal(#3/15/2024#, CDate(conexao.ProcurarValorSQL("SELECT Desde FROM clientes WHERE Id=2")))
             Assert.Empty(caixa.Textos)
         End Using

@@ -71,8 +71,14 @@ Public Class FrameworkTests
         Directory.CreateDirectory(Path.Combine(pasta, "b"))
         Assert.True(objArquivos.DescompactarArquivo(zip, Path.Combine(pasta, "b")))
         Assert.Equal("outro", File.ReadAllText(Path.Combine(pasta, "b", "dois.txt")).Trim())
+        objArquivos.SalvarArquivo(Path.Combine(pasta, "b", "sub", "dois.txt"), "sub")
+        Directory.CreateDirectory(Path.Combine(pasta, "b", "vazia"))
         Assert.True(objArquivos.CompactarDiretorio(Path.Combine(pasta, "dir.zip"), Path.Combine(pasta, "b"), True))
         Assert.False(objArquivos.VerificaDiretorio(Path.Combine(pasta, "b")))
+        ' Folders come back as they were.
+        Assert.True(objArquivos.DescompactarArquivo(Path.Combine(pasta, "dir.zip"), Path.Combine(pasta, "f")))
+        Assert.Equal({"outro", "sub"}, {File.ReadAllText(Path.Combine(pasta, "f", "dois.txt")).Trim(), File.ReadAllText(Path.Combine(pasta, "f", "sub", "dois.txt")).Trim()})
+        Assert.True(Directory.Exists(Path.Combine(pasta, "f", "vazia")))
 
         objArquivos.CopiarArquivo(Path.Combine(pasta, "a", "um.txt"), Path.Combine(pasta, "c", "copia.txt"))
         objArquivos.MoverArquivo(Path.Combine(pasta, "c", "copia.txt"), Path.Combine(pasta, "d", "movido.txt"))
@@ -114,7 +120,7 @@ Public Class FrameworkTests
     Public Sub CiphersRoundTripAndHashesMatchKnownValues()
         Dim cripto As New clsCriptografia
         Assert.Equal("minha senha", cripto.DecryptAes(cripto.EncryptAes("minha senha", "chave"), "chave"))
-        Assert.NotEqual("minha senha", cripto.DecryptAes(cripto.EncryptAes("minha senha", "chave"), "outra"))
+        Assert.Equal("", cripto.DecryptAes(cripto.EncryptAes("minha senha", "chave"), "outra"))
         Assert.Equal("texto secreto", cripto.DecryptECB(cripto.EncryptECB("texto secreto", "chave"), "chave"))
         Assert.Equal("Abc 123", cripto.Decrypt(cripto.Encrypt("Abc 123", "senha"), "senha"))
         Assert.Equal("900150983cd24fb0d6963f7d28e17f72", cripto.HashMD5("abc"))

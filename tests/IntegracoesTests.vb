@@ -113,7 +113,10 @@ Public Class IntegracoesTests
             email.ConfigurarAws("Torronex")
             Assert.True(email.EnviarEmail_Smtp("loja@exemplo.test", "", "Aws", "<b>x</b>", "e@exemplo.test"))
             email.UrlMailgun = Url & "/v3"
-            Assert.True(email.EnviarEmail_Gun("loja@exemplo.test", "Gun", "<p>api</p>", "f@exemplo.test", Anexos("tres.txt"), "g@exemplo.test"))
+            ' A relative name is found under "files".
+            Directory.CreateDirectory("files")
+            File.WriteAllText(Path.Combine("files", "relativo.txt"), "relativo")
+            Assert.True(email.EnviarEmail_Gun("loja@exemplo.test", "Gun", "<p>api</p>", "f@exemplo.test", Anexos("tres.txt") & ",relativo.txt", "g@exemplo.test"))
             Assert.Empty(caixa.Textos)
         End Using
         Dim smtp = Registros("smtp.jsonl")
@@ -123,7 +126,7 @@ Public Class IntegracoesTests
         Assert.Contains("<p>Olá</p>", smtp(0)("html").ToString())
         Assert.Equal({"Aws", "YOUR_SMTP_USERNAME"}, {smtp(1)("subject").ToString(), smtp(1)("user").ToString()})
         Dim gun = Registros("mail.jsonl").Single()
-        Assert.Equal({"torronex.example", "f@exemplo.test", "g@exemplo.test", "tres.txt"}, {gun("domain").ToString(), gun("to").ToString(), gun("cc").ToString(), gun("attachments")(0)("filename").ToString()})
+        Assert.Equal({"torronex.example", "f@exemplo.test", "g@exemplo.test", "tres.txt", "relativo.txt"}, {gun("domain").ToString(), gun("to").ToString(), gun("cc").ToString(), gun("attachments")(0)("filename").ToString(), gun("attachments")(1)("filename").ToString()})
 
         Dim integra As New clsIntegracoes With {.ServidorMailgun = "127.0.0.1", .UrlMailgun = Url & "/v3"}
         integra.ConfiguraEmail("127.0.0.1", 587, "u", "s", True)

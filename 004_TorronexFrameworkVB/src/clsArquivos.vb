@@ -153,8 +153,12 @@ Public Class clsArquivos
         Try
             If File.Exists(PathZipFileName) Then
                 Using zip = ZipFile.OpenRead(PathZipFileName)
+                    ' Folders are kept; an entry that would land outside PathSaida is skipped.
                     For Each entry In zip.Entries
-                        entry.ExtractToFile(Path.Combine(PathSaida, entry.Name), True)
+                        Dim Destino As String = Path.GetFullPath(Path.Combine(PathSaida, entry.FullName))
+                        If Not Destino.StartsWith(Path.GetFullPath(PathSaida).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar) Then Continue For
+                        Directory.CreateDirectory(Path.GetDirectoryName(Destino))
+                        If entry.Name <> "" Then entry.ExtractToFile(Destino, True)
                     Next
                 End Using
             End If

@@ -247,6 +247,7 @@ Public Class clsComputer
             requisicao.Credentials = New NetworkCredential(Usuario, Senha)
             requisicao.Method = WebRequestMethods.Ftp.ListDirectory
             Dim resposta As WebResponse = requisicao.GetResponse
+            resposta.Close()
             ' Both outcomes show a message box, so this needs an interactive session.
             MsgBox("Sucesso ao conectar no FTP.", MsgBoxStyle.Information)
             Return True

@@ -396,7 +396,7 @@ Public Class clsConexao
         'Não dá pra usar quando existe uma Trigger ativa na Inserção
 
         Dim MyDT As DataTable = AbrirSQL("SELECT LAST_INSERT_ID()")
-        If MyDT.Rows.Count > 0 Then
+        If MyDT?.Rows.Count > 0 Then
             Return MyDT.Rows(0).ItemArray(0)
         Else
             Return 0
@@ -405,7 +405,7 @@ Public Class clsConexao
 
     Public Function UltimoIDTabela(Tabela As String, Optional Campo As String = "Id") As Long
         Dim MyDT As DataTable = AbrirSQL("SELECT ifnull(Max(" & Campo & "),0) FROM " & Tabela & "")
-        If MyDT.Rows.Count > 0 Then
+        If MyDT?.Rows.Count > 0 Then
             Return MyDT.Rows(0).ItemArray(0)
         Else
             Return 0
@@ -415,7 +415,7 @@ Public Class clsConexao
     Public Function ProcurarValor(Tabela As String, CampoRetorno As String, Optional Condicao As String = "", Optional ValorIfNull As String = "") As String
         Try
             Dim MyDT As DataTable = AbrirSQL("SELECT " & CampoRetorno & " FROM " & Tabela & VerificaCondicao(Condicao) & "")
-            If MyDT.Rows.Count > 0 Then
+            If MyDT?.Rows.Count > 0 Then
                 Return MyDT.Rows(0).ItemArray(0) & ""
             Else
                 Return ValorIfNull
@@ -430,7 +430,7 @@ Public Class clsConexao
     Public Function ProcurarValorSQL(SQL As String, Optional ValorIfNull As String = "") As String
         Try
             Dim MyDT As DataTable = AbrirSQL(SQL)
-            If MyDT.Rows.Count > 0 Then
+            If MyDT?.Rows.Count > 0 Then
                 Return MyDT.Rows(0).ItemArray(0) & ""
             Else
                 Return ValorIfNull
@@ -445,7 +445,7 @@ Public Class clsConexao
     Public Function NovoID(Tabela As String, Campo As String, Optional Condicao As String = "") As Integer
         Try
             Dim MyDT As DataTable = AbrirSQL("SELECT ifnull(Max(" & Campo & "),0)+1 FROM " & Tabela & VerificaCondicao(Condicao) & "")
-            If MyDT.Rows.Count > 0 Then
+            If MyDT?.Rows.Count > 0 Then
                 Return MyDT.Rows(0).ItemArray(0)
             Else
                 Return 0
@@ -461,7 +461,7 @@ Public Class clsConexao
         Try
             If MyConn.State = ConnectionState.Open Then
                 Dim MyDT As DataTable = AbrirSQL("SELECT ifnull(Count(*),0) FROM " & Tabela & VerificaCondicao(Condicao) & "")
-                If MyDT.Rows.Count > 0 Then
+                If MyDT?.Rows.Count > 0 Then
                     Return MyDT.Rows(0).ItemArray(0)
                 Else
                     Return 0
@@ -479,12 +479,12 @@ Public Class clsConexao
         Try
             If MyConn.State = ConnectionState.Open Then
                 Dim MyDT As DataTable = AbrirSQL("SELECT " & CampoRetorno & " FROM " & Tabela & VerificaCondicao(Condicao) & "")
-                If MyDT.Rows.Count > 0 Then
+                If MyDT?.Rows.Count > 0 Then
                     For Each linha As DataRow In MyDT.Rows
                         Str &= linha.ItemArray(0) & ","
                     Next
                 End If
-                MyDT.Dispose()
+                MyDT?.Dispose()
             End If
         Catch ex As MySqlException
             objFuncoes.GravarLogEx("logConexoes", "ContaRegistros", ex, True)
@@ -497,7 +497,7 @@ Public Class clsConexao
         'Objetivo : Verificar se o Banco de Dados possui Tabelas
         Try
             Dim MyDT As DataTable = AbrirSQL("SHOW TABLES FROM " & Me.DadosConexao.DbName & "")
-            If MyDT.Rows.Count > 0 Then
+            If MyDT?.Rows.Count > 0 Then
                 Return MyDT.Rows.Count
             Else
                 Return 0
@@ -982,7 +982,7 @@ Public Class clsConexao
         'Objetivo : Verificar se a Tabela Existe
         Try
             Dim MyDT As DataTable = AbrirSQL("SHOW TABLES FROM " & DadosConexao.DbName & " LIKE '" & MySqlHelper.EscapeString(Tabela) & "'")
-            If MyDT.Rows.Count > 0 Then
+            If MyDT?.Rows.Count > 0 Then
                 Return True
             Else
                 Return False
@@ -1036,7 +1036,7 @@ Public Class clsConexao
         'Objetivo : Verificar se o Campo existe na Tabela
         If VerificarTabela(Tabela) Then
             Dim MyDT As DataTable = AbrirSQL("SHOW COLUMNS FROM " & Tabela & " FROM " & DadosConexao.DbName & " LIKE '" & MySqlHelper.EscapeString(Campo) & "'")
-            If MyDT.Rows.Count > 0 Then
+            If MyDT?.Rows.Count > 0 Then
                 Return True
             Else
                 Return False

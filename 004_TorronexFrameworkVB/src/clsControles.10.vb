@@ -413,7 +413,7 @@ Partial Public Class clsControles
                         End If
                     End If
                 Catch ex As Exception
-                    Return ""
+                    Return 0
                 End Try
             End Function
         End Class

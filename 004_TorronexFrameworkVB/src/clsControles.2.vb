@@ -563,8 +563,8 @@ Partial Public Class clsControles
                                                 If VerificaComboBox(DirectCast(ctrl, ComboBox)) Then
                                                     ' Setar Texto
                                                     objCombo.SetarComboTxt(DirectCast(ctrl, ComboBox), dt.Rows(0)(Nome))
-                                                Else
-                                                    ' Setar ID
+                                                ElseIf Not IsDBNull(dt.Rows(0)(Nome)) Then
+                                                    ' Setar ID (a null leaves the combo as it is)
                                                     If Left(LCase(Nome), 2) = "id" Then
                                                         DirectCast(ctrl, ComboBox).SelectedValue = CInt(dt.Rows(0)(Nome))
                                                     Else
@@ -577,9 +577,8 @@ Partial Public Class clsControles
                                             End If
 
                                         Case TypeOf ctrl Is CheckBox
-                                            ' The column must convert to Boolean; DBNull here
-                                            ' throws.
-                                            DirectCast(ctrl, CheckBox).Checked = dt.Rows(0)(Nome)
+                                            ' A null column leaves the box unchecked.
+                                            DirectCast(ctrl, CheckBox).Checked = Not IsDBNull(dt.Rows(0)(Nome)) AndAlso CBool(dt.Rows(0)(Nome))
 
                                         Case TypeOf ctrl Is DateTimePicker
                                             If Not IsDBNull(dt.Rows(0)(Nome)) Then

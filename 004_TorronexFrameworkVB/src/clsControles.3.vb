@@ -49,6 +49,8 @@ Partial Public Class clsControles
                                                         ' Lists always take their value from the first row,
                                                         ' whatever row is being applied.
                                                         objCombo.SetarComboTxt(ctrlComponente, tblColuna.Rows(0)(ctrlComponente.Name))
+                                                    ElseIf IsDBNull(tblColuna.Rows(0)(ctrlComponente.Name)) Then
+                                                        ' A null leaves the list as it is.
                                                     ElseIf Left(LCase(ctrlComponente.Name), 2) = "id" Then
                                                         CType(ctrlComponente, ComboBox).SelectedValue = CInt(tblColuna.Rows(0)(ctrlComponente.Name))
                                                     Else
@@ -58,9 +60,9 @@ Partial Public Class clsControles
                                                     CType(ctrlComponente, ComboBox).Text = tblColuna.Rows(0)(ctrlComponente.Name)
                                                 End If
                                             Case TypeOf ctrlComponente Is CheckBox
-                                                CType(ctrlComponente, CheckBox).Checked = Linha(Campo)
+                                                CType(ctrlComponente, CheckBox).Checked = Not IsDBNull(Linha(Campo)) AndAlso CBool(Linha(Campo))
                                             Case TypeOf ctrlComponente Is DateTimePicker
-                                                CType(ctrlComponente, DateTimePicker).Value = Linha(Campo)
+                                                If Not IsDBNull(Linha(Campo)) Then CType(ctrlComponente, DateTimePicker).Value = Linha(Campo)
                                         End Select
                                     End If
                                     ' The loop always advances so it ends, and every control

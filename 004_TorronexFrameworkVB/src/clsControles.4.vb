@@ -79,7 +79,7 @@ Partial Public Class clsControles
                                                 UpValores = objFuncoes.Concat(UpValores, Campo & "=" & Control.BackColor.ToArgb, ",")
                                             Else
                                                 Campos = objFuncoes.Concat(Campos, Campo, ",")
-                                                Valores = objFuncoes.Concat(Valores, "", ",")
+                                                Valores = objFuncoes.Concat(Valores, "''", ",")
                                                 UpValores = objFuncoes.Concat(UpValores, Campo & "=''", ",")
                                             End If
                                         Case Else
@@ -136,8 +136,8 @@ Partial Public Class clsControles
                                     Else
                                         If Left(Campo.ToLower, 2) = "id" Then
                                             Campos = objFuncoes.Concat(Campos, Campo, ",")
-                                            Valores = objFuncoes.Concat(Valores, "" & CType(Control, ComboBox).SelectedValue & "", ",")
-                                            UpValores = objFuncoes.Concat(UpValores, "" & (Campo & "=") & CType(Control, ComboBox).SelectedValue & "", ",")
+                                            Valores = objFuncoes.Concat(Valores, "" & If(CType(Control, ComboBox).SelectedValue, "Null") & "", ",")
+                                            UpValores = objFuncoes.Concat(UpValores, "" & (Campo & "=") & If(CType(Control, ComboBox).SelectedValue, "Null") & "", ",")
                                         Else
                                             Campos = objFuncoes.Concat(Campos, Campo, ",")
                                             Valores = objFuncoes.Concat(Valores, CType(Control, ComboBox).SelectedIndex, ",")

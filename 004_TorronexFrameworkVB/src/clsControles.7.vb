@@ -209,7 +209,7 @@ Partial Public Class clsControles
 
 
                     If csCampos <> "" And (Condicao <> "" Or Condicoes <> "") Then
-                        csSql = "UPDATE " & Tabela & " SET " & csCampos & " WHERE " & Condicao & Condicoes
+                        csSql = "UPDATE " & Tabela & " SET " & csCampos & " WHERE " & Condicao & If(Condicao <> "" And Condicoes <> "", " AND ", "") & Condicoes
                         Conexao.ExecutarSQLEx(csSql, True)
                     ElseIf Campos <> "" And Valores <> "" And Condicao = "" Then
                         If String.IsNullOrEmpty(Row.Cells(0).Value) Then

@@ -29,6 +29,7 @@ Partial Public Class clsControles
             Dim updates As String = ""
             Dim updatesw As String = ""
             Dim msg As String = ""
+            Dim imagens As New List(Of String())
 
             Try
 
@@ -54,7 +55,7 @@ Partial Public Class clsControles
                             Case "@=" : updatesw = objFuncoes.Concat(updatesw, Cel.Value, " AND ")
                             Case "@N" : updatesw = objFuncoes.Concat(updatesw, Cel.OwningColumn.Tag & "=" & objFuncoes.sqlNumber(Cel.Value, 0), " AND ")
                             Case "@T" : updatesw = objFuncoes.Concat(updatesw, Cel.OwningColumn.Tag & "='" & objFuncoes.TrataTextoSQL(Cel.Value, 0, False) & "'", " AND ")
-                            Case "IM" : If Cel.Tag <> "" Then Conexao.ExecutarSQLParam("UPDATE " & Tabela & " SET " & Campo & "=@Imagem WHERE " & Condicao, "@Imagem," & Cel.Tag)
+                            Case "IM" : If Cel.Tag <> "" Then imagens.Add({Campo, Cel.Tag}) ' Saved after the loop, with the key rows
                         End Select
                     End If
                 Next
@@ -68,9 +69,11 @@ Partial Public Class clsControles
                     Next
                 End If
 
+                Dim onde As String = Condicao & If(Condicao <> "" And updatesw <> "", " AND ", "") & updatesw
                 If updates <> "" And (Condicao <> "" Or updatesw <> "") Then
-                    Conexao.ExecutarSQLEx("UPDATE " & Tabela & " SET " & updates & " WHERE " & Condicao & If(Condicao <> "" And updatesw <> "", " AND ", "") & updatesw, True)
+                    Conexao.ExecutarSQLEx("UPDATE " & Tabela & " SET " & updates & " WHERE " & onde, True)
                 End If
+                For Each imagem In imagens : Conexao.ExecutarSQLParam("UPDATE " & Tabela & " SET " & imagem(0) & "=@Imagem WHERE " & onde, "@Imagem," & imagem(1)) : Next
 
                 ' Limpar variáveis 
                 campos = "" : params = "" : updates = "" : updatesw = ""
@@ -162,7 +165,7 @@ Partial Public Class clsControles
                     For Each row As DataGridViewRow In DataGrid.Rows
                         Dim c As String = ExtrairNomeCampo(row)
                         If LCase(c) = LCase(campo) Then
-                            CamposValores.Add(campo, row.Cells(2).Value)
+                            CamposValores(campo) = row.Cells(2).Value
                         End If
                     Next
                 Next

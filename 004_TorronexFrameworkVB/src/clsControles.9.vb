@@ -361,12 +361,13 @@ Partial Public Class clsControles
                         Item = Nothing
                     Next
 
-                    ' Lista.Tag can hold the key of an item to reselect after a refresh. It is
-                    ' cleared once matched, so it applies to one load only.
+                    ' Lista.Tag can hold the key of an item to reselect after a refresh, in place of
+                    ' the first item. It is cleared once matched, so it applies to one load only.
                     If CType(Lista.Tag, String) <> "" Then
                         Dim Item As ListViewItem
                         For Each Item In Lista.Items
                             If Item.Name.ToString = CType(Lista.Tag, String) Then
+                                Lista.Items(0).Selected = False
                                 Item.Selected = True
                                 Item.EnsureVisible()
                                 Lista.Tag = CObj("")
@@ -375,8 +376,8 @@ Partial Public Class clsControles
                     End If
 
                     If Lista.Items.Count > 0 Then
-                        Lista.Items(0).Selected = True
-                        Lista.Items(0).Focused = True
+                        If Lista.SelectedItems.Count = 0 Then Lista.Items(0).Selected = True
+                        Lista.SelectedItems(0).Focused = True
                         Lista.Focus()
                     End If
                 End If

@@ -233,7 +233,7 @@ Public Class clsCriptografia
 
             End Using
         Catch ex As Exception
-
+            Return ""
         End Try
 
         Return cryptTxt

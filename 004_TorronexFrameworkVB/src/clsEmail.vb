@@ -192,7 +192,7 @@ Public Class clsEmail
                 Dim aArquivos() As String
                 aArquivos = Split(Arquivos, ",")
                 For i As Integer = 0 To UBound(aArquivos)
-                    If File.Exists(aArquivos(i)) Then
+                    If File.Exists(System.IO.Path.Combine("files", aArquivos(i))) Then
                         ' Path.Combine returns the second argument unchanged when it is rooted.
                         ' Absolute paths are therefore sent as given, and relative ones are
                         ' resolved under "files".
