@@ -99,10 +99,11 @@ Public Class ConexaoTests
         Directory.CreateDirectory(pasta)
         Using imagem As New Bitmap(4, 3)
             imagem.SetPixel(1, 1, Color.Red)
-            imagem.Save(Path.Combine(pasta, "foto.png"), Imaging.ImageFormat.Png)
+            imagem.Save(Path.Combine(pasta, "FOTO.PNG"), Imaging.ImageFormat.Png)
         End Using
-        Assert.True(conexao.SalvarImagemMySQL(Path.Combine(pasta, "foto.png"), "pessoas", "Foto", "Id=1"))
-        Using lida = CType(conexao.BuscarImagemMySQL("pessoas", "Foto", "Id=1"), Bitmap)
+        Assert.True(conexao.SalvarImagemMySQL(Path.Combine(pasta, "FOTO.PNG"), "pessoas", "Foto", "Id=1"))
+        Using caixa As New CaixaDeMensagem(), lida = CType(conexao.BuscarImagemMySQL("pessoas", "Foto", "Id=1"), Bitmap)
+            Assert.Empty(caixa.Textos)
             Assert.Equal(New Size(4, 3), lida.Size)
             Assert.Equal(Color.Red.ToArgb(), lida.GetPixel(1, 1).ToArgb())
         End Using

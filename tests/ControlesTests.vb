@@ -313,6 +313,13 @@ Public Class ControlesTests
             Controles.DataGrid.RecuperarCampos(grade, True)
             Assert.Equal("Bia", grade.Rows(0).Cells(2).Value)
 
+            ' A null cell adds nothing to a column total.
+            Dim totais As New DataGridView
+            totais.Columns.Add("Valor", "Valor")
+            totais.Rows.Add(2.5)
+            totais.Rows.Add(DBNull.Value)
+            Assert.Equal(2.5, Controles.DataGrid.SomarColuna(totais, "Valor"))
+
             ' A grid of rows keyed by its first column: the condition and the key are both applied.
             Dim itens As New DataGridView With {.AllowUserToAddRows = False}
             form.Controls.Add(itens)

@@ -121,7 +121,7 @@ Public Class FrameworkTests
         Dim cripto As New clsCriptografia
         Assert.Equal("minha senha", cripto.DecryptAes(cripto.EncryptAes("minha senha", "chave"), "chave"))
         Assert.Equal("", cripto.DecryptAes(cripto.EncryptAes("minha senha", "chave"), "outra"))
-        Assert.Equal("texto secreto", cripto.DecryptECB(cripto.EncryptECB("texto secreto", "chave"), "chave"))
+        Assert.Equal("texto secreto: Feijão", cripto.DecryptECB(cripto.EncryptECB("texto secreto: Feijão", "chave"), "chave"))
         Assert.Equal("Abc 123", cripto.Decrypt(cripto.Encrypt("Abc 123", "senha"), "senha"))
         Assert.Equal("900150983cd24fb0d6963f7d28e17f72", cripto.HashMD5("abc"))
         Assert.Equal("BA7816BF8F01CFEA414140DE5DAE2223B00361A396177A9CB410FF61F20015AD", cripto.GenerateSHA256String("abc"))
@@ -161,6 +161,9 @@ Public Class FrameworkTests
         Assert.Equal(4, f.CalcularDigitoEAN13("789100000001"))
         Assert.Equal("31/12/2024", f.FormataData("2024-12-31"))
         Assert.Equal("&lt;b&gt;Arroz &amp; Feijão&lt;/b&gt;", f.HTMLXmlEncode("<b>Arroz & Feijão</b>"))
+        Assert.Equal(" AND %Ana%", f.AjustarCriterio("Ana", "Contenha"))
+        Assert.Equal(" AND Nome='Ana'", f.AjustarCriterio("Nome='Ana'"))
+        Assert.Equal({"-", "-", "x"}, {f.TratarObjeto(DBNull.Value, "-"), f.TratarObjeto(Nothing, "-"), f.TratarObjeto("x", "-")})
         Assert.Equal("'20241231'", f.sqlDate("31/12/2024"))
     End Sub
 End Class

@@ -152,13 +152,13 @@ Public Class IntegracoesTests
             Assert.True(email.EnviarEmail_Logs(logs, "Loja", "loja@exemplo.test", "RenbeRel"))
         End Using
         Assert.Empty(Directory.GetFiles(logs, "log*.txt"))
-        Assert.Equal(2, Registros("smtp.jsonl").Single()("attachments").Count())
+        Assert.Equal("Logs.zip", Registros("smtp.jsonl").Single()("attachments").Single()("filename").ToString())
 
         File.WriteAllText(Path.Combine(logs, "logSistema.txt"), "sistema")
         Dim integra As New clsIntegracoes With {.UrlMailgun = Url & "/v3"}
         Assert.True(integra.EnviarEmailLogs(logs, "Loja", "loja@exemplo.test", "RenbeRel"))
         Assert.Empty(Directory.GetFiles(logs, "log*.txt"))
-        Assert.Equal("logSistema.txt", Registros("mail.jsonl").Single()("attachments")(0)("filename").ToString())
+        Assert.Equal("Logs.zip", Registros("mail.jsonl").Single()("attachments").Single()("filename").ToString())
 
         ' A send that the mail API refuses keeps the logs.
         File.WriteAllText(Path.Combine(logs, "logSistema.txt"), "sistema")

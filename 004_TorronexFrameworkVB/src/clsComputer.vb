@@ -272,10 +272,11 @@ Public Class clsComputer
             ' "C:\bkp\base.zip". The whole file is held in memory.
             Dim bytes As Byte() = System.IO.File.ReadAllBytes(PathFileName & ".zip")
 
-            Dim requisicaoEscrita As IO.Stream = requisicao.GetRequestStream()
-            requisicaoEscrita.Write(bytes, 0, bytes.Length)
-            requisicaoEscrita.Close()
-            requisicaoEscrita.Dispose()
+            Using requisicaoEscrita As IO.Stream = requisicao.GetRequestStream()
+                requisicaoEscrita.Write(bytes, 0, bytes.Length)
+                requisicaoEscrita.Close()
+                requisicaoEscrita.Dispose()
+            End Using
 
             Return True
 

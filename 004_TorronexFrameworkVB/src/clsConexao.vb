@@ -573,11 +573,11 @@ Public Class clsConexao
             Dim MyImageSize As UInt32
             ms = New MemoryStream
             MyImage = Image.FromFile(PathFileName)
-            If InStr(PathFileName, "jpg") Then
+            If InStr(PathFileName, "jpg", CompareMethod.Text) Then
                 MyImage.Save(ms, Imaging.ImageFormat.Jpeg)
-            ElseIf InStr(PathFileName, "png") Then
+            ElseIf InStr(PathFileName, "png", CompareMethod.Text) Then
                 MyImage.Save(ms, Imaging.ImageFormat.Png)
-            ElseIf InStr(PathFileName, "gif") Then
+            ElseIf InStr(PathFileName, "gif", CompareMethod.Text) Then
                 MyImage.Save(ms, Imaging.ImageFormat.Gif)
             End If
             imgbytes = ms.GetBuffer

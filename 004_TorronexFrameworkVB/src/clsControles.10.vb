@@ -9,7 +9,7 @@ Partial Public Class clsControles
         ''' text is converted to a number as it is added.
         ''' </summary>
         Public Function SomarColunaCondicao(Lista As ListView, IndiceCol As Integer, IndiceCond As Integer, Condicao1 As String, Optional Condicao2 As String = "") As Double
-            If Lista.Columns.Count >= IndiceCol Then
+            If Lista.Columns.Count > IndiceCol Then
                 For Each Item As ListViewItem In Lista.Items
                     If LCase(Trim(Item.SubItems(IndiceCond).Text)) = LCase(Trim(Condicao1)) _
                         Or LCase(Trim(Item.SubItems(IndiceCond).Text)) = LCase(Trim(Condicao2)) Then

@@ -139,6 +139,7 @@ Partial Public Class clsControles
         Public Sub ExibirMensagem(PanelMsg As Panel, Mensagem As String, Optional Tipo As String = "Success")
             Dim lblMsg As New Label
 
+            For Each Anterior As Control In PanelMsg.Controls.OfType(Of Control).ToList() : Anterior.Dispose() : Next
             PanelMsg.Controls.Clear()
 
             lblMsg.Text = Mensagem

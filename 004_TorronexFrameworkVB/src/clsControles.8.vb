@@ -97,7 +97,7 @@ Partial Public Class clsControles
             Dim totalgeral As Double = 0
 
             For Each DG_Row As DataGridViewRow In DataGrid.Rows
-                totalgeral += DG_Row.Cells(ColumnName).Value
+                If Not IsDBNull(DG_Row.Cells(ColumnName).Value) Then totalgeral += DG_Row.Cells(ColumnName).Value
             Next
 
             Return totalgeral

@@ -517,12 +517,12 @@ Partial Public Class clsControles
 
         ''' <summary>
         ''' Column 0 is never summed. The cell text is converted to Double in the current culture,
-        ''' and non-numeric text throws. An index of 0 or less, or one past the column count,
+        ''' and non-numeric text throws. An index of 0 or less, or one at or past the column count,
         ''' returns 0.
         ''' </summary>
         Public Function SomarColuna(Lista As ListView, Indice As Integer, Optional Checked As Boolean = False) As Double
             If Indice > 0 Then
-                If Lista.Columns.Count >= Indice Then
+                If Lista.Columns.Count > Indice Then
                     If Checked Then
                         Dim Total As Double
                         ' With Checked set, only the checked items are summed.

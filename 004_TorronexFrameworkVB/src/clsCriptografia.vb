@@ -128,7 +128,7 @@ Public Class clsCriptografia
         ' Encode test_string into an array of bytes.
         DES.Key = MD5Hash(key)
         DES.Mode = CipherMode.ECB
-        Dim txt_bytes() As Byte = System.Text.Encoding.ASCII.GetBytes(stringToEncrypt)
+        Dim txt_bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(stringToEncrypt)
 
         ' Encrypt test_string.
         stringEncrypt = Convert.ToBase64String(DES.CreateEncryptor().TransformFinalBlock(txt_bytes, 0, txt_bytes.Length))
@@ -156,7 +156,7 @@ Public Class clsCriptografia
         Dim txt_bytes() As Byte = Convert.FromBase64String(stringToDecypt)
 
         ' Decrypt test_string.
-        stringDecrypt = System.Text.Encoding.ASCII.GetString(DES.CreateDecryptor().TransformFinalBlock(txt_bytes, 0, txt_bytes.Length))
+        stringDecrypt = System.Text.Encoding.UTF8.GetString(DES.CreateDecryptor().TransformFinalBlock(txt_bytes, 0, txt_bytes.Length))
 
         'Retorna o texto desincriptado
         Return stringDecrypt

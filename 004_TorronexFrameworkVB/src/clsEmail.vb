@@ -76,8 +76,8 @@ Public Class clsEmail
     ''' returns False.
     ''' </summary>
     Public Function EnviarEmail_Smtp(MailFrom As String, DisplayNameFrom As String, Subject As String, HtmlBody As String, MailTo As String, Optional Arquivos As String = "", Optional MailCC As String = "", Optional MailCCo As String = "", Optional Notification As Boolean = False) As Boolean
+        Dim mm As New MailMessage
         Try
-            Dim mm As New MailMessage
             If DisplayNameFrom <> "" Then
                 mm.From = New MailAddress(MailFrom, DisplayNameFrom)
             Else
@@ -158,8 +158,9 @@ Public Class clsEmail
             objFuncoes.GravarLogEx("logEmails", "EnviarEmail_Smtp", ex3, True)
             Return False
         Finally
-            ' This runs on success and on failure alike. It records host, port, sender and SSL,
-            ' but not the user or password.
+            ' This runs on success and on failure alike: the message and its attachments are
+            ' released, and host, port, sender and SSL are recorded, but not the user or password.
+            mm.Dispose()
             objFuncoes.GravarLog("logEmails", "EnviarEmail_Smtp", "Smtp=" & objEnvio.HostName & "/Port=" & objEnvio.Porta & "/From=" & MailFrom & "/SSL=" & objEnvio.UseSSL, False)
         End Try
     End Function
@@ -236,13 +237,13 @@ Public Class clsEmail
             Dim oArquivo As New clsArquivos
             Dim TextoArquivos As String = ""
             For Each item As FileInfo In itens
-                ' The list is comma-separated because EnviarEmail_Smtp splits Arquivos on commas.
+                ' The list is comma-separated because CompactarArquivo splits Arquivos on commas.
                 TextoArquivos = objFuncoes.Concat(TextoArquivos, item.FullName, ",")
             Next
 
             If TextoArquivos <> "" Then
                 oArquivo.CompactarArquivo(Path.Combine(PathLogFiles, "Logs.zip"), TextoArquivos, False)
-                Resultado = EnviarEmail_Smtp("sistemas@torronex.example", "Torronex Software", "Arquivos de Logs - " + Empresa, MontarHtmlEmail(HtmlEnviar, "04492741000198"), "desenvolvimento@torronex.example", TextoArquivos, "", "", False)
+                Resultado = EnviarEmail_Smtp("sistemas@torronex.example", "Torronex Software", "Arquivos de Logs - " + Empresa, MontarHtmlEmail(HtmlEnviar, "04492741000198"), "desenvolvimento@torronex.example", Path.Combine(PathLogFiles, "Logs.zip"), "", "", False)
                 ' Logs are deleted only after a reported successful send, so a failed send leaves
                 ' them in place for the next attempt.
                 If Resultado Then

@@ -83,9 +83,9 @@ Public Class clsFuncoes
 
       If Separador <> "" Then
         If LCase(Trim(Left(Trim(Criterio), Len(Separador)))) <> LCase(Trim(Separador)) Then
-          sCriterio = sCriterio & Space(1) & Separador & Space(1) & Criterio
+          sCriterio = Space(1) & Separador & Space(1) & If(sCriterio <> "", sCriterio, Criterio)
         Else
-          sCriterio = sCriterio & Space(1) & Criterio
+          sCriterio = Space(1) & If(sCriterio <> "", sCriterio, Criterio)
         End If
       End If
     End If
@@ -905,6 +905,7 @@ Public Class clsFuncoes
 
   Public Function TratarObjeto(Objeto As Object, Optional ValorIfNull As String = "") As String
     Try
+      If IsNothing(Objeto) OrElse IsDBNull(Objeto) Then Return ValorIfNull
       Return Objeto
     Catch ex As NullReferenceException
       Return ValorIfNull

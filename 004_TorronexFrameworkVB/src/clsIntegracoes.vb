@@ -128,7 +128,7 @@ Public Class clsIntegracoes
                 objArquivo.CompactarArquivo(IO.Path.Combine(PathLogFiles, "Logs.zip"), strArquivos, False)
                 ' Result is True only when EnviarMailGunApi answers HTTP 200. The log files are
                 ' deleted only when it is True.
-                Result = (EnviarMailGunApi("Arquivos de Logs - " & Empresa, MontarHtmlEmail(strMensagem, "12345678000199"), "sistemas@erp-vendor.example", "desenvolvimento@erp-vendor.example", strArquivos, "", "", False) = 200)
+                Result = (EnviarMailGunApi("Arquivos de Logs - " & Empresa, MontarHtmlEmail(strMensagem, "12345678000199"), "sistemas@erp-vendor.example", "desenvolvimento@erp-vendor.example", IO.Path.Combine(PathLogFiles, "Logs.zip"), "", "", False) = 200)
                 If Result Then
                     objArquivo.DeletarArquivosDiretorio(PathLogFiles, "log*.txt")
                 End If
@@ -164,7 +164,7 @@ Public Class clsIntegracoes
             If InStr(ArrayArquivos, ",") Then
                 Dim arrArquivos() As String = Split(ArrayArquivos, ",")
                 For I As Integer = 0 To UBound(arrArquivos)
-                    If IO.File.Exists(arrArquivos(I)) Then
+                    If IO.File.Exists(IO.Path.Combine("files", arrArquivos(I))) Then
                         ' Path.Combine returns the second argument unchanged when it is rooted, so
                         ' "C:\logs\log1.txt" stays as is, while a bare "log1.txt" becomes
                         ' "files\log1.txt".

@@ -57,9 +57,9 @@ Public Class clsMenuPainel
         SomaLargura = 0
         SomaAltura = 0
         ' Iterate over a ToList snapshot so removing buttons does not change the collection being
-        ' enumerated. Only Button controls are removed; other controls in the panel stay.
+        ' enumerated. Only Button controls are removed (disposed); other controls in the panel stay.
         For Each control As Control In Painel.Controls.OfType(Of Control).ToList()
-            If TypeOf (control) Is Button Then Painel.Controls.Remove(control)
+            If TypeOf (control) Is Button Then control.Dispose()
         Next
 
         For Each botao In Botoes
@@ -132,8 +132,10 @@ Public Class clsMenuPainel
         If Not IsNothing(ButtonFont) Then
             btMenu.Font = ButtonFont
         Else
-            ' Default font used when ConfigMenu was not given a font.
-            btMenu.Font = New Font("Tahoma", 9, FontStyle.Regular)
+            ' Default font used when ConfigMenu was not given a font, made once and kept for the
+            ' later buttons.
+            ButtonFont = New Font("Tahoma", 9, FontStyle.Regular)
+            btMenu.Font = ButtonFont
         End If
 
         'Carrega Imagem
