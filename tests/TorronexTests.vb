@@ -43,6 +43,9 @@ Public Class TorronexTests
             Next
             ' Text and separator lines take 15, blank ones 10, and each feed line 10, from 10.
             Assert.Equal(10 + 15 + 15 + 15 + 10 + 15 + 2 * 10, form.TamanhoTotal)
+            ' The page holds all of it.
+            Dim documento = CType(GetType(FormImpressao).GetField("PrintDocument1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form), Drawing.Printing.PrintDocument)
+            Assert.True(documento.DefaultPageSettings.PaperSize.Height >= form.TamanhoTotal)
             Assert.True(form.Visible)
         End Using
     End Sub
@@ -109,6 +112,7 @@ Public Class TorronexTests
             Assert.Contains("DarumaFrameWork: iImprimirCodigoBarras_ECF CODE39 2 50 1 7891000000028 H ", linhas)
             Assert.Contains(linhas, Function(l) l.StartsWith("DarumaFrameWork: iAcionarGaveta_DUAL") OrElse l.StartsWith("DarumaFrameWork: eAbrirGaveta"))
             Assert.Contains("HprtPrinter: PrtPrinterCreator i9", linhas)
+            Assert.Contains("HprtPrinter: PrtSetCharacterSet 1252", linhas)
             Assert.Contains(linhas, Function(l) l.StartsWith("HprtPrinter: PrtPrintText alinhamento=0 atributo=3 tamanho=0 Total"))
             Assert.Contains("HprtPrinter: PrtCutPaper 1 255", linhas)
         Finally

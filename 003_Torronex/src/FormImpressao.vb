@@ -15,10 +15,10 @@ Public Class FormImpressao
     Public objImpressao As New List(Of Impressao)
 
     Private Sub FormImpressao_Shown(sender As Object, e As EventArgs) Handles Me.Shown
-        ' PaperSize is in hundredths of an inch, so the slip is 3 inches wide and 15 per item
-        ' tall. For example, 40 items give 600, or 6 inches. Blank items and feed lines are not
-        ' measured separately.
-        PrintDocument1.DefaultPageSettings.PaperSize = New PaperSize("", 300, objImpressao.Count * 15)
+        ' PaperSize is in hundredths of an inch, so the slip is 3 inches wide and, below the top
+        ' offset of 10, 15 per item and 10 per feed line tall. For example, 40 items and 2 feed
+        ' lines give 630. Blank items are measured as 15.
+        PrintDocument1.DefaultPageSettings.PaperSize = New PaperSize("", 300, 10 + objImpressao.Count * 15 + LinhasFeed * 10)
         PrintDocument1.DefaultPageSettings.Margins = New Margins(10, 10, 10, 10)
         ' The handler is attached before the preview gets the document, because the preview
         ' renders the page by raising PrintPage.
@@ -63,6 +63,7 @@ Public Class FormImpressao
             For Each item In objImpressao
 
                 IncLinha = 0
+                SmallDefaultFont.Dispose()
                 ' InStr is 1-based and returns 0 when the flag is absent, so "FB" or "TC" anywhere
                 ' in Parametros counts.
                 If InStr(item.Parametros, "FB") <> 0 Then 'Fonte Bold
@@ -105,6 +106,7 @@ Public Class FormImpressao
                 Next
             End If
 
+            SmallDefaultFont.Dispose()
             Me.TamanhoTotal = yPos
             ' The whole slip is always one page.
             e.HasMorePages = False

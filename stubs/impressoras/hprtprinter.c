@@ -1,5 +1,6 @@
-/* Stand-in for HPRT's HprtPrinter.dll (ElginNF): answers 0 (success), hands out a printer handle and appends each
- * call to the printer file. Its strings are declared LPTStr, which Mono passes as UTF-8. */
+/* Stand-in for HPRT's HprtPrinter.dll (ElginNF): answers 0 (success), hands out a printer handle (PrtSetCharacterSet
+ * refuses any other) and appends each call to the printer file. Its strings are declared LPTStr, which Mono passes as
+ * UTF-8. */
 #include "impressora.h"
 #define D "HprtPrinter"
 static int impressora;
@@ -17,4 +18,4 @@ int PrtSetTextFont(void *handle, int fonte) { return anotar(0, D, "PrtSetTextFon
 int PrtPrinterInitialize(void *handle) { return anotar(0, D, "PrtPrinterInitialize"); }
 int PrtPrintSymbolW(void *handle, int tipo, const char *dados, int nivel, int largura, int altura, int alinhamento) { return anotar(0, D, "PrtPrintSymbol %d %d %d %d %d %s", tipo, nivel, largura, altura, alinhamento, dados); }
 int PrtFeedLine(void *handle, int linhas) { return anotar(0, D, "PrtFeedLine %d", linhas); }
-int PrtSetCharacterSet(int handle, int conjunto) { return anotar(0, D, "PrtSetCharacterSet %d", conjunto); }
+int PrtSetCharacterSet(void *handle, int conjunto) { return handle == &impressora ? anotar(0, D, "PrtSetCharacterSet %d", conjunto) : -1; }

@@ -329,11 +329,10 @@ Namespace Integracoes.Delivery
                             ' is positive.
                             If AgruparComp Then
 
-                                ' Grouping counts entries with the same name and ignores each
-                                ' option's own quantity. Two "Bacon" entries of quantity 2 print
-                                ' "2x Bacon".
+                                ' Grouping adds up the quantities of the entries with the same
+                                ' name. Two "Bacon" entries of quantity 2 print "4x Bacon".
                                 For Each OpcionalAgrupado In OpcionaisAgrupados.options.GroupBy(Function(x) x.name)
-                                    AdicionarItem("TXT", Microsoft.VisualBasic.Space(6) & OpcionalAgrupado.Count.ToString & "x " & OpcionalAgrupado.Key)
+                                    AdicionarItem("TXT", Microsoft.VisualBasic.Space(6) & OpcionalAgrupado.Sum(Function(x) x.quantity).ToString & "x " & OpcionalAgrupado.Key)
                                 Next
 
                             Else
@@ -545,16 +544,18 @@ Namespace Integracoes.Delivery
                 AdicionarItem("TXT", "TOTAIS DO PEDIDO", "", "FB")
 
                 AdicionarItem("LIN")
-                AdicionarItem("TXT", "SUBTOTAL", Format$(pedido.payment.subtotal, "#,##0.00"), "")
-                AdicionarItem("TXT", "TAXA ENTREGA", Format$(pedido.payment.delivery, "#,##0.00"), "")
-                AdicionarItem("LIN")
-                AdicionarItem("TXT", "TOTAL", Format$(pedido.payment.total, "#,##0.00"), "FB")
-                AdicionarItem("LIN")
+                If Not IsNothing(pedido.payment) Then
+                    AdicionarItem("TXT", "SUBTOTAL", Format$(pedido.payment.subtotal, "#,##0.00"), "")
+                    AdicionarItem("TXT", "TAXA ENTREGA", Format$(pedido.payment.delivery, "#,##0.00"), "")
+                    AdicionarItem("LIN")
+                    AdicionarItem("TXT", "TOTAL", Format$(pedido.payment.total, "#,##0.00"), "FB")
+                    AdicionarItem("LIN")
 
-                'Totais de pagamento
-                '---------------------------------------
-                If Not IsNothing(pedido.payment.payment_form) Then
-                    AdicionarItem("TXT", pedido.payment.payment_form.method, pedido.payment.total)
+                    'Totais de pagamento
+                    '---------------------------------------
+                    If Not IsNothing(pedido.payment.payment_form) Then
+                        AdicionarItem("TXT", pedido.payment.payment_form.method, pedido.payment.total)
+                    End If
                 End If
 
 
@@ -591,7 +592,7 @@ Namespace Integracoes.Delivery
                 'Imprimindo o topo
                 '-----------------
                 AdicionarItem("TXT", $"Pedido {pedido.displayId}", "", "TC,FB,FS15")
-                AdicionarItem("TXT", $"Localizador {pedido.customer.phone.localizer}", "", "TC,FB,FS15")
+                If Not IsNothing(pedido.customer) Then AdicionarItem("TXT", $"Localizador {pedido.customer.phone.localizer}", "", "TC,FB,FS15")
                 AdicionarItem("TXT", pedido.createdAt, "", "TC")
 
                 If pedido.orderTiming = "SCHEDULED" Then

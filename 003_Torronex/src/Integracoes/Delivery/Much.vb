@@ -178,6 +178,7 @@ Public Class Much
                 Dim objreader As StreamReader
                 objreader = New StreamReader(filejson)
                 Dim fileString As String = objreader.ReadToEnd()
+                objreader.Close()
                 objOrder = JsonConvert.DeserializeObject(Of orderdm)(fileString, settings)
                 ' objJson keeps the raw text. From the file it is a single order, but from the API
                 ' it is the docs array.
@@ -190,10 +191,10 @@ Public Class Much
                 objApi.Execute("GET", "/orders?_id=" + id, "", "json")
                 If objApi.Success Then
                     Dim jsonResponse As JObject = JObject.Parse(objApi.Conteudo)
-                    If jsonResponse.HasValues Then
+                    If jsonResponse.HasValues AndAlso jsonResponse("docs")?.HasValues Then
                         Dim pStr As String = jsonResponse("docs").ToString
                         ' The query by _id returns a docs array, and only its first element is
-                        ' used. docs must hold at least one order.
+                        ' used. An empty docs array (order not found) returns False.
                         objOrder = JsonConvert.DeserializeObject(Of orderdm())(pStr, settings)(0)
                         objJson = jsonResponse("docs").ToString
                         Return True

@@ -58,7 +58,7 @@ Public Class Vipv2
             If objApi.Success Then
                 objApi.Access_Token = ObjAutentica.token
                 objFuncoes.GravarLog("logDelivery-Vip", "AutenticarApi", objApi.Resposta)
-                objFuncoes.GravarLog("logDelivery-Vip", "AutenticarApi", "Token=" & ObjAutentica.token)
+                objFuncoes.GravarLog("logDelivery-Vip", "AutenticarApi", "Token=****" & Right(ObjAutentica.token, 4))
                 Return True
             Else
                 objFuncoes.GravarLog("logDelivery-Vip", "AutenticarApi", objApi.Resposta, True)
@@ -278,6 +278,7 @@ Public Class Vipv2
             If IO.File.Exists(filejson) Then
                 Dim objReader As New IO.StreamReader(filejson)
                 Dim json As String = objReader.ReadToEnd()
+                objReader.Close()
                 objOrder = JsonConvert.DeserializeObject(Of Order)(json, New JsonApiSerializer.JsonApiSerializerSettings)
                 Return True
             End If

@@ -247,6 +247,7 @@ Public Class Vipv3
             If System.IO.File.Exists(filejson) Then
                 Dim sr = New System.IO.StreamReader(filejson)
                 Dim json = sr.ReadToEnd()
+                sr.Close()
                 ' The file is read as JSON:API through JsonApiSerializerSettings, while the API
                 ' reply below uses plain Json.NET settings.
                 objOrder = JsonConvert.DeserializeObject(Of Order.Order_Root)(json, New JsonApiSerializerSettings())

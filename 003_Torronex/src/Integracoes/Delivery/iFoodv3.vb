@@ -189,6 +189,7 @@ Public Class iFoodv3
             If System.IO.File.Exists(filejson) Then
                 Dim reader As New IO.StreamReader(filejson)
                 Dim text As String = reader.ReadToEnd()
+                reader.Close()
                 objOrder = JsonConvert.DeserializeObject(Of order_root)(text)
                 ' objJson keeps the raw order text so the caller can use it alongside the parsed
                 ' objOrder.

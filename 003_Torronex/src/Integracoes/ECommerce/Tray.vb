@@ -55,10 +55,12 @@ Public Class Tray
 
         Dim body As String = "refresh_token=" & objAuth.Refresh_Token
 
-        objApi.Execute("GET", "/auth", "", "form")
         objApi.AddParameter("application/x-www-form-urlencoded", body, "json", "body")
+        objApi.Execute("GET", "/auth", "", "form")
 
         If objApi.Success Then
+            objAuth.Access_Token = objApi.Access_Token
+            objAuth.Refresh_Token = objApi.Refresh_Token
             Return True
         Else
             objFuncoes.GravarLog("logAPI-Tray", "RefreshApi", objApi.Resposta, True)
@@ -117,7 +119,7 @@ Public Class Tray
     Public Function Get_Customer(customerid As String) As Boolean
         objApi.Execute("GET", "/customers/" & customerid & "?access_token=" & objAuth.Access_Token, "", "json")
         If objApi.Success Then
-            Dim ster As String = JsonConvert.DeserializeObject(objApi.Conteudo)
+            Dim ster As String = JsonConvert.DeserializeObject(objApi.Conteudo).Item("Customer").ToString()
             objCustomer = JsonConvert.DeserializeObject(Of Customer)(ster)
             Return True
         Else

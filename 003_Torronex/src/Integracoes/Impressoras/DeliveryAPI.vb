@@ -139,55 +139,59 @@ Namespace Integracoes.Impressoras
             ' ownsHandle is True, so closing the SafeFileHandle also closes the OS handle.
             hImpressora = New SafeFileHandle(ptrImpressora, True)
             fsImpressora = New FileStream(hImpressora, FileAccess.Write)
-            ' The default StreamWriter encoding is UTF-8, so only ASCII text and control bytes
-            ' arrive unchanged.
-            swImpressora = New StreamWriter(fsImpressora)
+            ' Windows-1252 writes one byte per character, so accented text and the feed count
+            ' arrive unchanged; ESC t 16 selects the printer's matching WPC1252 table.
+            swImpressora = New StreamWriter(fsImpressora, System.Text.Encoding.GetEncoding(1252))
 
-            ' ESC @ resets the printer state. ESC ! 1 then selects font B for the whole receipt.
-            swImpressora.Write(Chr(27) & "@")
-            swImpressora.Write(Chr(27) & "!" & Chr(1))
+            Try
+                ' ESC @ resets the printer state. ESC ! 1 then selects font B for the whole receipt.
+                swImpressora.Write(Chr(27) & "@")
+                swImpressora.Write(Chr(27) & "t" & Chr(16))
+                swImpressora.Write(Chr(27) & "!" & Chr(1))
 
-            For Each objItem As Impressao In objImpressao
-                If objItem.Tipo = "TXT" Then
-                    If objItem.Texto2 <> "" Then
-                        ' "FB" anywhere in Parametros makes the line bold.
-                        If InStr(objItem.Parametros, "FB") <> 0 Then
-                            ' Bold is switched on and back off around the single line so it does
-                            ' not carry into the next item.
-                            swImpressora.Write(Chr(27) & "E" & Chr(1))
-                            swImpressora.WriteLine(AppGlobals.objFuncoes.MontaLinha2(Colunas, objItem.Texto1, objItem.Texto2))
-                            swImpressora.Write(Chr(27) & "E" & Chr(0))
+                For Each objItem As Impressao In objImpressao
+                    If objItem.Tipo = "TXT" Then
+                        If objItem.Texto2 <> "" Then
+                            ' "FB" anywhere in Parametros makes the line bold.
+                            If InStr(objItem.Parametros, "FB") <> 0 Then
+                                ' Bold is switched on and back off around the single line so it does
+                                ' not carry into the next item.
+                                swImpressora.Write(Chr(27) & "E" & Chr(1))
+                                swImpressora.WriteLine(AppGlobals.objFuncoes.MontaLinha2(Colunas, objItem.Texto1, objItem.Texto2))
+                                swImpressora.Write(Chr(27) & "E" & Chr(0))
+                            Else
+                                swImpressora.WriteLine(AppGlobals.objFuncoes.MontaLinha2(Colunas, objItem.Texto1, objItem.Texto2))
+                            End If
                         Else
-                            swImpressora.WriteLine(AppGlobals.objFuncoes.MontaLinha2(Colunas, objItem.Texto1, objItem.Texto2))
+                            If InStr(objItem.Parametros, "FB") <> 0 Then
+                                swImpressora.Write(Chr(27) & "E" & Chr(1))
+                                swImpressora.WriteLine(objItem.Texto1)
+                                swImpressora.Write(Chr(27) & "E" & Chr(0))
+                            Else
+                                swImpressora.WriteLine(objItem.Texto1)
+                            End If
                         End If
-                    Else
-                        If InStr(objItem.Parametros, "FB") <> 0 Then
-                            swImpressora.Write(Chr(27) & "E" & Chr(1))
-                            swImpressora.WriteLine(objItem.Texto1)
-                            swImpressora.Write(Chr(27) & "E" & Chr(0))
-                        Else
-                            swImpressora.WriteLine(objItem.Texto1)
-                        End If
+                    ElseIf objItem.Tipo = "LIN" Then
+                        ' Prints one dash per column, e.g. Colunas 48 gives 48 dashes.
+                        swImpressora.WriteLine(AppGlobals.objFuncoes.RepeatStr("-", Colunas))
+                    ElseIf objItem.Tipo = "ESP" Then
+                        ' ESC d n feeds n lines. With the default LinhasFeed of 0 nothing is fed.
+                        ' Items whose Tipo is not TXT, LIN or ESP are ignored.
+                        swImpressora.Write(Chr(27) & "d" & Chr(LinhasFeed))
                     End If
-                ElseIf objItem.Tipo = "LIN" Then
-                    ' Prints one dash per column, e.g. Colunas 48 gives 48 dashes.
-                    swImpressora.WriteLine(AppGlobals.objFuncoes.RepeatStr("-", Colunas))
-                ElseIf objItem.Tipo = "ESP" Then
-                    ' ESC d n feeds n lines. With the default LinhasFeed of 0 nothing is fed.
-                    ' Items whose Tipo is not TXT, LIN or ESP are ignored.
-                    swImpressora.Write(Chr(27) & "d" & Chr(LinhasFeed))
-                End If
-            Next
+                Next
 
-            ' ESC m is the partial cut, issued once after all items.
-            swImpressora.Write(Chr(27) & "m")
+                ' ESC m is the partial cut, issued once after all items.
+                swImpressora.Write(Chr(27) & "m")
 
-            fsImpressora.Flush()
-            ' Closing the writer flushes its buffer and closes the stream and handle, so the Close
-            ' calls after it have nothing left to release.
-            swImpressora.Close()
-            fsImpressora.Close()
-            hImpressora.Close()
+                fsImpressora.Flush()
+            Finally
+                ' Closing the writer flushes its buffer and closes the stream and handle, so the Close
+                ' calls after it have nothing left to release; on an error they are released as well.
+                swImpressora.Close()
+                fsImpressora.Close()
+                hImpressora.Close()
+            End Try
         End Sub
 
         Private Class Win32API

@@ -56,7 +56,7 @@ Namespace Integracoes.Impressoras
         Public Shared Function PrtFeedLine(ByVal handle As IntPtr, ByVal lines As Integer) As Integer
         End Function
         <DllImport("HprtPrinter.dll", EntryPoint:="PrtSetCharacterSet", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.Cdecl)>
-        Public Shared Function PrtSetCharacterSet(ByVal handle As Integer, ByVal caracterSet As Integer) As Integer
+        Public Shared Function PrtSetCharacterSet(ByVal handle As IntPtr, ByVal caracterSet As Integer) As Integer
         End Function
 
         Dim printer As IntPtr

@@ -37,11 +37,12 @@ Namespace Integracoes.Logistica
                 ObjAutentica.baseURL = "https://api.taximachine.com.br/api/integracao"
             End If
 
-            ' Both username and password must be non-empty, or objApi is left unconfigured.
+            ' Both username and password must be non-empty, or objApi is left unconfigured and False
+            ' is returned.
             If ObjAutentica.username <> "" And ObjAutentica.password <> "" Then
                 objApi.Configure(ObjAutentica.baseURL)
                 objApi.ConfigureAuthBasic(ObjAutentica.username, ObjAutentica.password, ObjAutentica.baseURL)
-
+                Return True
             End If
 
             AutenticarApi = False

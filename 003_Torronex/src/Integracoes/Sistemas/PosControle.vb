@@ -41,7 +41,7 @@ Namespace Integracoes.Sistemas
                 objApi.AddHeader("Ocp-Apim-Subscription-Key", objAuth.subscriptionkey)
 
                 'Dados do Body
-                Dim data As String = $"username={objAuth.username}&password={objAuth.password}"
+                Dim data As String = $"username={Uri.EscapeDataString(objAuth.username)}&password={Uri.EscapeDataString(objAuth.password)}"
 
                 'Executando a rota de login
                 objApi.Execute("POST", objApi.BaseURL & "/v2/auth/token", data, "form")

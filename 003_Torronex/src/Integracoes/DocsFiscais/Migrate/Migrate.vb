@@ -45,7 +45,7 @@ Public Class Migrate
             Dim body = JsonConvert.SerializeObject(ObjAutentica)
             objApi.Execute("POST", "/invoicy/auth", body.ToString, "json")
             If objApi.Success Then
-
+                Return True
             Else
                 objFuncoes.GravarLog("logDelivery", "DM-AutenticarApi", objApi.Resposta, True)
             End If
