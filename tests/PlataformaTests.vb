@@ -103,6 +103,13 @@ Public Class PlataformaTests
             Assert.Equal({"9,99", "A"}, {ListaErpTests.Linha(form, "1003").SubItems(7).Text, ListaErpTests.Linha(form, "1003").SubItems(10).Text})
             Assert.Equal("S", ListaErpTests.Linha(form, "1005").SubItems(9).Text)
         End Using
+
+        ' With the ERP unreachable at start, sending still ends with the totals.
+        Ambiente.EscreverIni("torronex", "renberel_torronex", "1", "1")
+        Using caixa As New CaixaDeMensagem(), form = ListaErpTests.AbrirAplicativo()
+            form.BtnEnviar.PerformClick()
+            Assert.Equal("0", form.Rodape.Controls("NACHOULOCAL").Text)
+        End Using
     End Sub
 
     <Fact>
@@ -124,6 +131,21 @@ Public Class PlataformaTests
             form.BtnBaixar.PerformClick()
             Dim pao = ListaErpTests.Linha(form, "1004")
             Assert.Equal({"14,90", "A"}, {pao.SubItems(7).Text, pao.SubItems(10).Text})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CadastrarSendsQuotesAndBackslashesInNames()
+        RenbeRel.objParametros.InicializarParametros()
+        Dim produtos = New List(Of Models.ProductDTO) From {New Models.ProductDTO With {.external_code = "2001", .name = "Copo ""Max"" 300ml", .category_name = "Utilidades\Copos", .price = 5D}}
+        Using form As New RenbeRel.FormNEDelivery With {.listaprodutos = produtos}, caixa As New CaixaDeMensagem(DialogResult.Yes, DialogResult.OK)
+            form.Show()
+            form.Lista.Items(0).Checked = True
+            form.BtnCadastrar.PerformClick()
+            Assert.StartsWith("Cadastro efetuado com sucesso.", caixa.Textos(1))
+            Dim cadastro = JObject.Parse(File.ReadAllText(Path.Combine(Ambiente.PastaPrograma, "Temp", "UltimoCadastro.json")))
+            Dim produto = cadastro("data")("attributes")("products")(0)
+            Assert.Equal({form.Lista.Items(0).SubItems(3).Text, "Utilidades\Copos"}, {produto("name").ToString(), produto("category_name").ToString()})
         End Using
     End Sub
 

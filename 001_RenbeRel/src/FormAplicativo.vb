@@ -16,11 +16,11 @@ Public Class FormAplicativo
     ''' <summary>
     ''' Platform items with no matching ERP row.
     ''' </summary>
-    Private ListaNELocal As List(Of Models.ProductDTO)
+    Private ListaNELocal As New List(Of Models.ProductDTO)
     ''' <summary>
     ''' ERP rows with no matching platform item, built from the row values for registration.
     ''' </summary>
-    Private ListaNEDelivery As List(Of Models.ProductDTO)
+    Private ListaNEDelivery As New List(Of Models.ProductDTO)
 
 
     Private Sub FormAtualiza_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -590,9 +590,9 @@ Public Class FormAplicativo
 
 
     Private Sub Busca_LostFocus(sender As Object, e As EventArgs) Handles Busca.LostFocus
-        ' Prefix search over all columns starting at the first item. Only the first match is
-        ' selected.
-        Dim lista As ListViewItem = Me.Lista.FindItemWithText(Busca.Text, True, 0, True)
+        ' Prefix search over all columns starting at the first item (none when the list is
+        ' empty). Only the first match is selected.
+        Dim lista As ListViewItem = Me.Lista.FindItemWithText(Busca.Text)
         If Not IsNothing(lista) Then
             lista.EnsureVisible()
             lista.Selected = True

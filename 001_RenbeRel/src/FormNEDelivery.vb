@@ -71,13 +71,13 @@ Public Class FormNEDelivery
                     ' objects even when rows without a code are skipped.
                     If i > 0 Then body.Append(",")
                     ' The code fills both id and external_code. Name and category are sent as
-                    ' shown in the list, already in proper case.
+                    ' shown in the list, already in proper case, as escaped JSON strings.
                     body.Append("{ " &
                                 """id"": """ & li.SubItems(1).Text & """, " &
                                 """external_code"": """ & li.SubItems(1).Text & """, " &
                                 """ean"": """ & li.SubItems(2).Text & """, " &
-                                """name"": """ & li.SubItems(3).Text & """, " &
-                                """category_name"": """ & Trim(li.SubItems(4).Text) & """, " &
+                                """name"": " & Newtonsoft.Json.JsonConvert.ToString(li.SubItems(3).Text) & ", " &
+                                """category_name"": " & Newtonsoft.Json.JsonConvert.ToString(Trim(li.SubItems(4).Text)) & ", " &
                                 """price"": " & objFuncoes.sqlDecimalJson(li.SubItems(5).Text) & "}")
                     i += 1
                 End If
