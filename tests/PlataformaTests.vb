@@ -55,7 +55,7 @@ Public Class PlataformaTests
             Dim rodape = Function(nome As String) form.Rodape.Controls(nome).Text
             Assert.Equal({"2", "1", "1", "4", "5"}, {rodape("NACHOULOCAL"), rodape("NACHOUDELIVERY"), rodape("DESATUALIZADOS"), rodape("ATUALIZADOS"), rodape("TOTALITENS")})
 
-            ' R9: the platform items with no ERP row.
+            ' The platform items with no ERP row.
             Using caixa As New CaixaDeMensagem()
                 Dim codigos As String() = Nothing
                 caixa.QuandoAbrir("FormNELocal", Sub(f)

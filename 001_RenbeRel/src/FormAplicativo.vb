@@ -234,7 +234,7 @@ Public Class FormAplicativo
         objApi.Configure(objParametros.UrlApi, "Token token=" & objParametros.Token, True)
 
         ' Pages of 100 are followed through links.next. The base URL is stripped because
-        ' ConfiguraApi already prefixes it. The loop ends when next is absent or empty.
+        ' Configure already prefixes it. The loop ends when next is absent or empty.
         Dim url = "/v2/products?page%5Bnumber%5D=1&page%5Bsize%5D=100"
         AppGlobals.objFuncoes.GravarLog("logApi", "BtnBaixar_Click", url, False)
 
@@ -243,9 +243,8 @@ Public Class FormAplicativo
             ' On a failed page nothing is saved and VerificarItems is not run, so the previous
             ' ListaProdutos.json stays in use.
             If objApi.Success Then
-                Dim listaProdutos As New List(Of Models.ProductDTO)
                 Dim JsonO As JObject = JObject.Parse(objApi.Conteudo)
-                listaProdutos = JsonConvert.DeserializeObject(Of List(Of Models.ProductDTO))(objApi.Conteudo, New JsonApiSerializerSettings())
+                Dim listaProdutos As List(Of Models.ProductDTO) = JsonConvert.DeserializeObject(Of List(Of Models.ProductDTO))(objApi.Conteudo, New JsonApiSerializerSettings())
                 For Each obj As ProductDTO In listaProdutos
                     listapdv.Add(obj)
                 Next
@@ -314,9 +313,8 @@ Public Class FormAplicativo
                             ' below still run.
                             rp.price = CDec(listview1.SubItems(5).Text)
                             rp.stock = CDec(listview1.SubItems(8).Text)
-                            rp.paused = CBool(IIf(listview1.SubItems(9).Text = "S", True, False))
-                            Dim p As ProductDTO = rp
-                            ListaNEDelivery.Add(p)
+                            rp.paused = (listview1.SubItems(9).Text = "S")
+                            ListaNEDelivery.Add(rp)
                         End If
                     Next
                     For Each item As ProductDTO In listappdv
