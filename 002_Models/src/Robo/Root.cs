@@ -143,7 +143,7 @@ namespace Models.Robo
         public object deleted_at { get; set; }
         public int is_pizza { get; set; }
         /// <summary>
-        /// The Complement type is not declared alongside the other order types here.
+        /// The add-ons of this group, each a Complement.
         /// </summary>
         public List<Complement> complements { get; set; }
     }
