@@ -54,7 +54,6 @@ Public Class FormImpressao
             ' Text and separator rows advance 15 units and blank rows advance 10. For example, two
             ' text rows and one blank row end at 10+15+15+10 = 50.
             Dim yPos As Integer = 10
-            Dim reciept As String = ""
             Dim myStringFormat As New StringFormat
             myStringFormat.Alignment = StringAlignment.Near
             Dim IncLinha As Integer

@@ -971,10 +971,10 @@ Namespace Integracoes.Delivery
 
                     Case "Generica"
 
-                        Dim frmNOBreak As FormImpressao
-                        frmNOBreak = New FormImpressao
+                        Dim frmImpressao As FormImpressao
+                        frmImpressao = New FormImpressao
 
-                        With frmNOBreak
+                        With frmImpressao
                             .Colunas = objConfig.Colunas
                             .LinhasFeed = objConfig.LinhasFeed
                             .NomeImpressora = objConfig.Impressora

@@ -1,6 +1,5 @@
 Imports Newtonsoft.Json
 Imports Torronex.FrameworkVB
-Imports Torronex.Models.Integracoes.Sistemas.Dominio
 
 Namespace Integracoes.Fiscal
 Public Class Dominio

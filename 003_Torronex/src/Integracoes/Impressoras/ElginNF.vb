@@ -77,7 +77,7 @@ Namespace Integracoes.Impressoras
                 retorno = PrtPortOpenW(printer, Porta)
 
                 'Atualização Print 911_SG de 02/08/24
-                Dim print_cr As Integer = PrtSetCharacterSet(printer, 1252)
+                PrtSetCharacterSet(printer, 1252)
                 'Fim Atualização Print 911_SG de 02/08/24
             End If
             Return retorno
