@@ -341,9 +341,9 @@ Partial Public Class clsControles
 #Region "Carga Json para o TreeView"
 
    Public Sub LoadJsonToTreeView(ByVal Tree As TreeView, ByVal json As String)
-     Dim newJsonVeiw As New JsonToTreeView
+     Dim newJsonView As New JsonToTreeView
 
-     newJsonVeiw.LoadJsonToTreeView(Tree, json)
+     newJsonView.LoadJsonToTreeView(Tree, json)
    End Sub
 
    Private Class JsonToTreeView

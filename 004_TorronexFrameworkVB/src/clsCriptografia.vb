@@ -137,7 +137,7 @@ Public Class clsCriptografia
         Return stringEncrypt
     End Function
 
-    Public Function DecryptECB(ByVal stringToDecypt As String, ByVal key As String) As String
+    Public Function DecryptECB(ByVal stringToDecrypt As String, ByVal key As String) As String
 
         'Desincriptar o texto
         '-----------------
@@ -153,7 +153,7 @@ Public Class clsCriptografia
 
         DES.Key = MD5Hash(key)
         DES.Mode = CipherMode.ECB
-        Dim txt_bytes() As Byte = Convert.FromBase64String(stringToDecypt)
+        Dim txt_bytes() As Byte = Convert.FromBase64String(stringToDecrypt)
 
         ' Decrypt test_string.
         stringDecrypt = System.Text.Encoding.UTF8.GetString(DES.CreateDecryptor().TransformFinalBlock(txt_bytes, 0, txt_bytes.Length))

@@ -1010,8 +1010,8 @@ Public Class clsFuncoes
       Return True
     End If
 
-    Dim RegrexInt As New Regex("^[0-9]+$")
-    If RegrexInt.IsMatch(Numero) Then
+    Dim RegexInt As New Regex("^[0-9]+$")
+    If RegexInt.IsMatch(Numero) Then
       Return True
     End If
 
